@@ -1,0 +1,15 @@
+namespace DalnoZo.Radical
+{
+    /// <summary>
+    /// Each value corresponds to one four-character code in SoundFile.
+    /// </summary>
+    public enum AudioFormatEncodings : uint
+    {
+        PCM,
+        VAG,
+        PCMB,
+        XADP,
+        GADP,
+        RADP
+    }
+}
