@@ -3,7 +3,6 @@ Imports System.Text
 Imports System.Xml
 Imports DalnoZo
 Imports DalnoZo.Radical
-Imports DalnoZo.Radical.Pure3D
 Imports DalnoZo.LSPArchive
 
 Partial Public Class Launcher
@@ -330,11 +329,11 @@ Partial Public Class Launcher
         ''' advanced after a removal because the next sibling moves into slot i. Returns True if
         ''' anything was removed anywhere in the tree.
         ''' </summary>
-        Private Function MinifyChunk(ByVal Chunk As Chunk) As Boolean
+        Private Function MinifyChunk(ByVal Chunk As P3D.Chunk) As Boolean
             Dim Result As Boolean = False
             Dim i As Integer = 0
             Do While i < Chunk.Children.Count
-                If Chunk.Children(i).Type = &H7000 Then
+                If Chunk.Children(i)._Identifier = P3D.Chunk.Identifier.History Then
                     Chunk.Children.RemoveAt(i)
                     Result = True
                 Else

@@ -5,7 +5,6 @@ Imports System.IO
 Imports System.Reflection
 Imports System.Xml
 Imports DalnoZo
-Imports DalnoZo.Radical.Pure3D
 Imports DalnoZo.LSPArchive
 Imports DalnoZo.LSPUT
 
@@ -134,13 +133,14 @@ Partial Public Class Launcher
                 ' the path in the message.
                 If CompileSection.MinifyArt AndAlso String.Compare(Extension, ".p3d", True, CultureInfo.InvariantCulture) = 0 Then
                     Try
-                        Dim P3DFile As New Pure3D.File(Nothing)
-                        Dim FileType As Pure3D.FileTypes
-                        P3DFile.Load(Path, FileType, Nothing)
-                        If FileType = Pure3D.FileTypes.P3D Then
-                            If MinifyChunk(P3DFile.RootChunk) Then
+                        Dim RootChunk As P3D.Chunk = Nothing
+                        Using Input As New FileStream(Path, FileMode.Open, FileAccess.Read, FileShare.Read)
+                            If New BinaryReader(Input).ReadUInt32() = P3D.Chunk.Identifier.Pure3DFile Then Input.Seek(0, SeekOrigin.Begin) : RootChunk = P3D.LoadFile(Input)
+                        End Using
+                        If RootChunk IsNot Nothing Then
+                            If MinifyChunk(RootChunk) Then
                                 Dim P3DStream As New MemoryStream()
-                                P3DFile.Write(P3DStream)
+                                RootChunk.Write(P3DStream)
                                 Dim P3DReleasable As New Releasable(Of Stream)(P3DStream)
                                 Streamable = New StreamStreamable(P3DReleasable)
                                 P3DReleasable.Release()

@@ -195,10 +195,10 @@ Partial Public Class Launcher
 
             Dim ModProperty As INIFile.Section.Property = MiscellaneousSection.GetProperty("Mod", False, False)
             If ModProperty IsNot Nothing Then
-                ModProperty.GetValue(Me.Mod)
+                ModProperty.GetValue(Me.IsMod)
             Else
                 ' don't allow hacks to be mods
-                Me.Mod = (Me.Hack Is Nothing)
+                Me.IsMod = (Me.Hack Is Nothing)
             End If
 
             Dim HideFromPlayHistoryProperty As INIFile.Section.Property = MiscellaneousSection.GetProperty("HideFromPlayHistory", False, False)

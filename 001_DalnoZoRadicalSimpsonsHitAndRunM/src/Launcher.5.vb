@@ -224,12 +224,12 @@ Partial Public Class Launcher
                         ' Each section name is a car. Names already in Util.CarModels are not
                         ' counted as custom.
                         For Each Section As INIFile.Section In Meta.Sections
-                            If Not Util.CarModels.Contains(Section.Name) Then CustomCarNames.Add(Section.Name)
+                            If Not DalnoZo.Radical.Simpsons.HitAndRun.Util.CarModels.Contains(Section.Name) Then CustomCarNames.Add(Section.Name)
                             Dim IndexProperty As INIFile.Section.Property = Section.GetProperty("Index", False, False)
                             Dim Value As Int32
                             ' An index counts as custom only if it parses, is not in
                             ' Util.CarIndices and is not 96.
-                            If IndexProperty IsNot Nothing AndAlso IndexProperty.GetValue(Value) AndAlso Not Util.CarIndices.Contains(Value) AndAlso Value <> 96 Then CustomCarIndices.Add(Value)
+                            If IndexProperty IsNot Nothing AndAlso IndexProperty.GetValue(Value) AndAlso Not DalnoZo.Radical.Simpsons.HitAndRun.Util.CarIndices.Contains(Value) AndAlso Value <> 96 Then CustomCarIndices.Add(Value)
                             Section = Section.GetNextDuplicateSection(False)
                         Next
                     End If

@@ -274,7 +274,7 @@ Partial Public Class Launcher
                 Dim Result As String = ""
                 ' A "|" in the type name is escaped with a backslash, and the field ends with "|".
                 ' For example, EncryptedModData gives "EncryptedModData|".
-                Result = Result & Util.EscapeCharacters(Me.Type.ToString(), {"|"c}, "\"c) & "|"
+                Result = Result & DalnoZo.Util.EscapeCharacters(Me.Type.ToString(), {"|"c}, "\"c) & "|"
                 Return Result
             End Function
 
@@ -596,9 +596,9 @@ Partial Public Class Launcher
 
             Property12 = MiscellaneousSection.GetProperty("Mod", False, False)
             If Property12 IsNot Nothing Then
-                Property12.GetValue(Me.[Mod])
+                Property12.GetValue(Me.IsMod)
             Else
-                Me.[Mod] = False
+                Me.IsMod = False
             End If
 
             Property13 = MiscellaneousSection.GetProperty("RequiredLicense", False, False)

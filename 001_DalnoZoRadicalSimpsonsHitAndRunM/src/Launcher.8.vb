@@ -1,15 +1,14 @@
 Imports System.Runtime.InteropServices
 Partial Public Class Launcher
     Partial Public Class ConflictingMod
-        Public ct As [Mod]
         Public Sub New(ByVal ConflictingMod As [Mod], ByVal Conflicts() As String)
-            ct = ConflictingMod
+            [Mod] = ConflictingMod
             Me.Conflicts = Conflicts
         End Sub
         Public Overrides Function ToString() As String
             ' The result is a header line followed by one conflict per line, such as "A:", "B",
             ' "C".
-            Dim Result As String = LanguageLocalisation.ApplyFormat("{0}:", ct.ToString)
+            Dim Result As String = LanguageLocalisation.ApplyFormat("{0}:", [Mod].ToString)
             For Each Item As String In Conflicts
                 Result &= vbNewLine & Item
             Next
@@ -78,7 +77,7 @@ Public Class LSPArchiveCopyable
     ''' <param name="Stream">The stream to copy the archive to.</param>
     Public Overridable Sub CopyTo(ByVal Stream As IO.Stream) Implements ICopyable.CopyTo
         Using stream2 = New SubStream(Stream)
-            Archive.Save(Stream)
+            Archive.Save(stream2)
         End Using
     End Sub
     ''' <summary>

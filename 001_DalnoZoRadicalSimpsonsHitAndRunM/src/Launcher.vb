@@ -9,7 +9,7 @@ Partial Public Class Launcher
     ''' </summary>
     Public Shared IgnoreRequiredSystem As Boolean
     Public Shared Testing As Boolean
-    Public LoadedMods As Dictionary(Of String, [Mod])
+    Public LoadedMods As New Dictionary(Of String, [Mod])(StringComparer.OrdinalIgnoreCase)
 
     ''' <summary>
     ''' Every callback returns Nothing to mean "use the setting's default". GetModSettings calls

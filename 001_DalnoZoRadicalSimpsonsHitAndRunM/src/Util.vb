@@ -714,4 +714,55 @@ Public Module Util
 
     End Class
 
+    ''' <summary>
+    ''' How CompareVersion compares its first version with its second.
+    ''' </summary>
+    Public Enum VersionComparisonType
+        Equal
+        GreaterThanOrEqual
+        LessThan
+        LaterNotSame
+    End Enum
+
+    ''' <summary>
+    ''' Compares two versions. Missing components count as 0, and so does a missing version: any version is greater
+    ''' than or equal to Nothing.
+    ''' </summary>
+    Public Function CompareVersion(A As Version, B As Version, Type As VersionComparisonType) As Boolean
+        Dim Result As Integer = GetVersionParts(A).Zip(GetVersionParts(B), Function(X, Y) X.CompareTo(Y)).FirstOrDefault(Function(C) C <> 0)
+        Select Case Type
+            Case VersionComparisonType.Equal
+                Return Result = 0
+            Case VersionComparisonType.GreaterThanOrEqual
+                Return Result >= 0
+            Case VersionComparisonType.LessThan
+                Return Result < 0
+            Case Else
+                Return Result > 0
+        End Select
+    End Function
+
+    Private Function GetVersionParts(Version As Version) As Integer()
+        If Version Is Nothing Then Return {0, 0, 0, 0}
+        Return {Version.Major, Version.Minor, Math.Max(Version.Build, 0), Math.Max(Version.Revision, 0)}
+    End Function
+
+    ''' <summary>
+    ''' Formats a version as major.minor with build and revision only when they are not 0, e.g. "1.22.2" or "1.23".
+    ''' </summary>
+    Public Function FormatVersion(Version As Version) As String
+        Dim Parts As List(Of Integer) = GetVersionParts(Version).ToList()
+        While Parts.Count > 2 AndAlso Parts.Last() = 0
+            Parts.RemoveAt(Parts.Count - 1)
+        End While
+        Return String.Join(".", Parts)
+    End Function
+
+    ''' <summary>
+    ''' Whether this is a 32-bit process on a 64-bit system.
+    ''' </summary>
+    Public Function IsWow64Process() As Boolean
+        Return Not Environment.Is64BitProcess AndAlso Environment.Is64BitOperatingSystem
+    End Function
+
 End Module
