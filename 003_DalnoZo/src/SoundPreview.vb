@@ -118,8 +118,6 @@ Public Class SoundPreview
         Sound.Save(Stream)
         Stream.Seek(0, IO.SeekOrigin.Begin)
         My.Computer.Audio.Play(Stream, If(CheckBox2.Checked, AudioPlayMode.BackgroundLoop, AudioPlayMode.Background))
-        Stream.Close()
-        Stream.Dispose()
 
         ' Timing starts after Play returns.
         StartTicks = Environment.TickCount
