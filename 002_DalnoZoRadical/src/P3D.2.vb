@@ -807,7 +807,7 @@ Namespace DalnoZo.Radical
                 ' child left to right and wrapping into rows. Otherwise the first Image child is
                 ' returned as it is.
                 If Me.ImageWidth > 0 And Me.ImageHeight > 0 Then
-                    Dim Bitmap As New Bitmap(Me.ImageWidth, Me.ImageHeight)
+                    Dim Bitmap As New Bitmap(CInt(Me.ImageWidth), CInt(Me.ImageHeight))
 
                     Dim XOffset As Integer = 0
                     Dim YOffset As Integer = 0

@@ -801,7 +801,7 @@ Partial Public NotInheritable Class P3D
         ''' </summary>
         Public Sub ConvertToOBJ(ByVal OBJ As Model)
             For Each PrimGroup In Me.GetOldPrimGroups
-                PrimGroup.ConvertToOBJ(OBJ, Me.Name)
+                PrimGroup.ConvertToOBJ(OBJ, {Me.Name})
             Next
         End Sub
 

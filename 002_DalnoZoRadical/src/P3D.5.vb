@@ -372,7 +372,7 @@ Partial Public NotInheritable Class P3D
         Public Weights As Vector3()
         Public Sub New(ParentChunk As Chunk, Weights As Vector3())
             MyBase.New(ParentChunk)
-            _Identifier = Identifier.PositionList
+            _Identifier = Identifier.WeightList
             Me.Weights = Weights
         End Sub
         Public Sub New(ParentChunk As Chunk)
@@ -558,7 +558,7 @@ Partial Public NotInheritable Class P3D
             Return LoadChunk(Chunk, Group)
         End Function
         Public Function LoadChunk(Path As String) As Chunk
-            Return LoadChunk(Path, My.Computer.FileSystem.GetName(Path))
+            Return LoadChunk(Path, Global.My.Computer.FileSystem.GetName(Path))
         End Function
         Public Function GetChildren() As Chunk() Implements IChunk.GetChildren
             Dim Children As New List(Of Chunk)

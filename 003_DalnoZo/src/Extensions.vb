@@ -77,4 +77,55 @@ Public Module Extensions
         Return String.Equals(A, B, If(IgnoreCase, StringComparison.OrdinalIgnoreCase, StringComparison.Ordinal))
     End Function
 #End Region
+#Region "DirectX"
+    <Extension()> Public Function ReadVector2(ByVal Reader As IO.BinaryReader) As Vector2
+        Return New Vector2(Reader.ReadSingle(), Reader.ReadSingle())
+    End Function
+
+    <Extension()> Public Function ReadVector3(ByVal Reader As IO.BinaryReader) As Vector3
+        Return New Vector3(Reader.ReadSingle(), Reader.ReadSingle(), Reader.ReadSingle())
+    End Function
+
+    <Extension()> Public Function ReadQuaternion(ByVal Reader As IO.BinaryReader) As Quaternion
+        Return New Quaternion(Reader.ReadSingle(), Reader.ReadSingle(), Reader.ReadSingle(), Reader.ReadSingle())
+    End Function
+
+    ''' <summary>
+    ''' Reads sixteen Singles, M11 to M44 row by row.
+    ''' </summary>
+    <Extension()> Public Function ReadMatrix(ByVal Reader As IO.BinaryReader) As Matrix
+        Dim M As New Matrix
+        M.M11 = Reader.ReadSingle() : M.M12 = Reader.ReadSingle() : M.M13 = Reader.ReadSingle() : M.M14 = Reader.ReadSingle()
+        M.M21 = Reader.ReadSingle() : M.M22 = Reader.ReadSingle() : M.M23 = Reader.ReadSingle() : M.M24 = Reader.ReadSingle()
+        M.M31 = Reader.ReadSingle() : M.M32 = Reader.ReadSingle() : M.M33 = Reader.ReadSingle() : M.M34 = Reader.ReadSingle()
+        M.M41 = Reader.ReadSingle() : M.M42 = Reader.ReadSingle() : M.M43 = Reader.ReadSingle() : M.M44 = Reader.ReadSingle()
+        Return M
+    End Function
+
+    <Extension()> Public Sub Write(ByVal Writer As IO.BinaryWriter, ByVal Value As Vector2)
+        Writer.Write(Value.X) : Writer.Write(Value.Y)
+    End Sub
+
+    <Extension()> Public Sub Write(ByVal Writer As IO.BinaryWriter, ByVal Value As Vector3)
+        Writer.Write(Value.X) : Writer.Write(Value.Y) : Writer.Write(Value.Z)
+    End Sub
+
+    <Extension()> Public Sub Write(ByVal Writer As IO.BinaryWriter, ByVal Value As Quaternion)
+        Writer.Write(Value.X) : Writer.Write(Value.Y) : Writer.Write(Value.Z) : Writer.Write(Value.W)
+    End Sub
+
+    <Extension()> Public Sub Write(ByVal Writer As IO.BinaryWriter, ByVal Value As Matrix)
+        For Each Item As Single In New Single() {Value.M11, Value.M12, Value.M13, Value.M14, Value.M21, Value.M22, Value.M23, Value.M24,
+                                                 Value.M31, Value.M32, Value.M33, Value.M34, Value.M41, Value.M42, Value.M43, Value.M44}
+            Writer.Write(Item)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' The vector mirrored in X (X negated).
+    ''' </summary>
+    <Extension()> Public Function FlipX(ByVal Value As Vector3) As Vector3
+        Return New Vector3(-Value.X, Value.Y, Value.Z)
+    End Function
+#End Region
 End Module
