@@ -406,7 +406,7 @@ Public Module Util
             If GetType(Launcher.Mod.Setting.MultipleChoiceSettingCondition).IsAssignableFrom(Condition.GetType) Then
                 ' The current value comes from the launcher callback. When the callback gives
                 ' Nothing, the setting's default is used instead.
-                If Not CompareValue(If(Launcher.GetModMultipleChoiceSettingCallback(DirectCast(Condition.ConditionSetting, Launcher.Mod.MultipleChoiceSetting)), DirectCast(Condition.ConditionSetting, Launcher.Mod.MultipleChoiceSetting).GetDefaultValue(GameEXEPath)), _
+                If Not CompareValue(DirectCast(Condition.ConditionSetting, Launcher.Mod.MultipleChoiceSetting).Options2.GetValue(If(Launcher.GetModMultipleChoiceSettingCallback(DirectCast(Condition.ConditionSetting, Launcher.Mod.MultipleChoiceSetting)), DirectCast(Condition.ConditionSetting, Launcher.Mod.MultipleChoiceSetting).GetDefaultValue(GameEXEPath))), _
                     DirectCast(Condition, Launcher.Mod.Setting.MultipleChoiceSettingCondition).Value, DirectCast(Condition, Launcher.Mod.Setting.MultipleChoiceSettingCondition).Operator) Then
                     Return False
                 End If
