@@ -79,6 +79,9 @@ Public Class UpdateServer
         Dim Match = Regex.Match(If(UserAgent, ""), "ModLauncher/(\d+(\.\d+)*)")
         If Not Match.Success Then Return Nothing
         Dim Client As Version = Version.Parse(If(Match.Groups(2).Success, Match.Groups(1).Value, Match.Groups(1).Value & ".0"))
+        ' Missing parts count as 0, so 1.26 is the same version as 1.26.0.
+        Client = New Version(Client.Major, Client.Minor, Math.Max(Client.Build, 0), Math.Max(Client.Revision, 0))
+        Dim Latest As New Version(Me.Latest.Major, Me.Latest.Minor, Math.Max(Me.Latest.Build, 0), Math.Max(Me.Latest.Revision, 0))
         Dim WantsDownloadURL As Boolean = Array.IndexOf(Query.TrimStart("?"c).Split("&"c), "downloadURL") >= 0
 
         Using Stream As New MemoryStream(), Writer As New BinaryWriter(Stream)
