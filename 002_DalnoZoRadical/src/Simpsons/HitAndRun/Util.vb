@@ -6,8 +6,10 @@ Namespace DalnoZo.Radical.Simpsons.HitAndRun
     Public Module Util
 
         Public Enum GameVersion
-            ReleaseEnglish
-            ReleaseFrenchOrGerman
+            English
+            International
+            Demo
+            BestSellerSeries
             Beta
             Unknown
         End Enum
@@ -19,15 +21,22 @@ Namespace DalnoZo.Radical.Simpsons.HitAndRun
             Unknown
         End Enum
 
+        Public Enum GameSubVersionInternational
+            Final
+            German
+            Spanish
+            Unknown
+        End Enum
+
         Public Function GetInstallDirectory() As String
             ' The value is read from the .DEFAULT user hive. A missing key or value yields
             ' Nothing, which callers test for.
-            Return CStr(My.Computer.Registry.GetValue("HKEY_USERS\.DEFAULT\Software\Simpsons", "SIMPSONSPATH", Nothing))
+            Return CStr(Global.My.Computer.Registry.GetValue("HKEY_USERS\.DEFAULT\Software\Simpsons", "SIMPSONSPATH", Nothing))
         End Function
 
         ''' <summary>
         ''' Throws for a DLL, a native-subsystem image or a non-i386 machine type.
-        ''' GameSubVersionFrenchOrGerman is assigned only when the result is ReleaseFrenchOrGerman
+        ''' GameSubVersionFrenchOrGerman is assigned only when the result is International
         ''' and is left untouched otherwise.
         ''' </summary>
         Public Function DetectVersion(ByVal GameEXEPath As String, ByRef GameSubVersionFrenchOrGerman As GameSubVersionFrenchOrGerman) As GameVersion
@@ -56,7 +65,7 @@ Namespace DalnoZo.Radical.Simpsons.HitAndRun
                     ' that byte order.
                     Select Case .ReadUInt32()
                         Case &HFADDD83DUI : Return GameVersion.Beta
-                        Case &H4B89F00CUI : Return GameVersion.ReleaseEnglish
+                        Case &H4B89F00CUI : Return GameVersion.English
                         ' Only this release needs a second probe at another address to tell its
                         ' language.
                         Case &HC980F363UI
@@ -69,12 +78,46 @@ Namespace DalnoZo.Radical.Simpsons.HitAndRun
                                 Case &HF7E4A528UI : GameSubVersionFrenchOrGerman = GameSubVersionFrenchOrGerman.English
                                 Case Else : GameSubVersionFrenchOrGerman = GameSubVersionFrenchOrGerman.Unknown
                             End Select
-                            Return GameVersion.ReleaseFrenchOrGerman
+                            Return GameVersion.International
                         Case Else
                             Return GameVersion.Unknown
                     End Select
                 End With
             End Using
+        End Function
+
+        ''' <summary>
+        ''' The newer edition model: for the International release SubVersion is Final (the French
+        ''' probe), German or Unknown, and is left untouched otherwise. With Throw False a file the
+        ''' probe rejects gives Unknown instead of an exception.
+        ''' </summary>
+        Public Function DetectVersion(ByVal GameEXEPath As String, ByRef SubVersion As GameSubVersionInternational, ByVal [Throw] As Boolean) As GameVersion
+            Dim OldSubVersion As GameSubVersionFrenchOrGerman = GameSubVersionFrenchOrGerman.Unknown
+            Dim Result As GameVersion
+            Try
+                Result = DetectVersion(GameEXEPath, OldSubVersion)
+            Catch ex As Exception When Not [Throw]
+                Return GameVersion.Unknown
+            End Try
+            If Result = GameVersion.International Then
+                Select Case OldSubVersion
+                    Case GameSubVersionFrenchOrGerman.French : SubVersion = GameSubVersionInternational.Final
+                    Case GameSubVersionFrenchOrGerman.German : SubVersion = GameSubVersionInternational.German
+                    Case Else : SubVersion = GameSubVersionInternational.Unknown
+                End Select
+            End If
+            Return Result
+        End Function
+
+        ''' <summary>
+        ''' The edition's name for messages such as "The {0} is not supported.": "English version".
+        ''' </summary>
+        Public Function GetVersionName(ByVal Version As GameVersion) As String
+            Select Case Version
+                Case GameVersion.BestSellerSeries : Return "Best Seller Series version"
+                Case GameVersion.Unknown : Return "unknown version"
+                Case Else : Return Version.ToString() & " version"
+            End Select
         End Function
 
         Public Function IsValidGamePath(ByVal Path As String) As Boolean
