@@ -1,6 +1,7 @@
 Public Class ChoreoTests
     Private Const Text As String = "// A comment" & vbCrLf & "root ""main""" & vbCrLf & "{" & vbCrLf & "    size 10 ""a"";// one" & vbCrLf & vbCrLf &
-        "    child ""c""" & vbCrLf & "    {" & vbCrLf & "        x 1;" & vbCrLf & "    };" & vbCrLf & "};"
+        "    child ""c""" & vbCrLf & "    {" & vbCrLf & "        x 1;" & vbCrLf & "    };" & vbCrLf &
+        "    group" & vbCrLf & "    {" & vbCrLf & "        y  2;// last" & vbCrLf & "    };" & vbCrLf & "};"
 
     Private Shared Function Save(ByVal Choreo As Radical.Choreo) As String
         Dim Writer As New StringWriter()
@@ -20,9 +21,14 @@ Public Class ChoreoTests
         Assert.Equal(" one", Size.Comment)
         Assert.Null(Root.Elements(1).Comment)
         Assert.Equal("x", DirectCast(DirectCast(Root.Elements(2), Radical.Choreo.Container).Elements(0), Radical.Choreo.Definition).Name)
-        Assert.Equal(Text, Save(Choreo))
+        ' A nameless container, two spaces after a name, a comment on a block's last line.
+        Dim Group = DirectCast(Root.Elements(3), Radical.Choreo.Container)
+        Assert.Null(Group.Name)
+        Assert.Equal({"2"}, DirectCast(Group.Elements.Single(), Radical.Choreo.Definition).Values.Select(Function(V) V.Value))
+        Assert.Equal(4, Root.Elements.Count)
+        Assert.Equal(Text.Replace("y  2", "y 2"), Save(Choreo))
         Dim Again As New Radical.Choreo()
         Again.Load(New StringReader(Save(Choreo)))
-        Assert.Equal(Text, Save(Again))
+        Assert.Equal(Text.Replace("y  2", "y 2"), Save(Again))
     End Sub
 End Class

@@ -34,7 +34,7 @@ Public Class Choreo
                 Writer.Write("//" & Comment)
                 ' When the next element is a blank line its indentation is left out unless
                 ' SaveIndentationOnBlankLines is set, so that line stays empty.
-                If Not LastLine Then Writer.Write(vbNewLine & If(NextLineBlank AndAlso Not Choreo.SaveIndentationOnBlankLines, "", Choreo.GetIndentation(Indentation)))
+                If Not LastElement Then Writer.Write(vbNewLine & If(NextLineBlank AndAlso Not Choreo.SaveIndentationOnBlankLines, "", Choreo.GetIndentation(Indentation)))
             ElseIf Not LastElement AndAlso Choreo.SaveNewLines Then
                 Writer.Write(vbNewLine & If(NextLineBlank AndAlso Not Choreo.SaveIndentationOnBlankLines, "", Choreo.GetIndentation(Indentation)))
             End If
@@ -222,13 +222,14 @@ Public Class Choreo
                 Return
             ElseIf Char.IsWhiteSpace(Character) Then
                 ContainerNameOrDefinitionValue = Nothing
-                Phase = LoadPhase.ExpectingContainerNameOrOpeningBraceOrFirstDefinitionValue
+                Phase = LoadPhase.ExpectingWhiteSpace : NextPhase = LoadPhase.ExpectingContainerNameOrOpeningBraceOrFirstDefinitionValue
                 Return
             ElseIf Character = """"c Then
                 ContainerNameOrDefinitionValue = Nothing
                 Phase = LoadPhase.ExpectingContainerNameOrOpeningBraceOrFirstDefinitionValue
             Else
                 ContainerTypeOrDefinitionName &= Character
+                IncludeNewLine = False
                 Return
             End If
         End If
