@@ -207,6 +207,7 @@ Public Class LauncherTests
         Assert.Equal("The file 'art\cars\a.p3d'.", Conflicts(0))
         Assert.Contains("The custom car name 'mycar'.", Conflicts)
         Assert.Contains("The custom car index 200.", Conflicts)
+        Assert.Contains("The skin preview animation for level 4.", Conflicts)
         Assert.Equal("The screenshot taken sound.", Conflicts.Last())
         Assert.Null(Launcher.GetModConflicts(A, C))
         Dim Conflicting = Launcher.GetConflictingMods(A).Single()
@@ -304,7 +305,7 @@ Public Class LauncherTests
         Launcher.CheckSupport(GameVersion.International, Hacks.Where(Function(H) H.Name <> "HackSupport").ToList(), New List(Of Launcher.Mod) From {M}, UnsupportingHacks, UnsupportingMods)
         Assert.Equal(3, UnsupportingHacks.Count)
         Assert.Equal({M}, UnsupportingMods)
-        Assert.Throws(Of Exception)(Sub() Launcher.CheckSupport(GameVersion.International, Hacks, New List(Of Launcher.Mod), UnsupportingHacks, UnsupportingMods))
+        Assert.Equal("The International version is not supported.", Assert.Throws(Of Exception)(Sub() Launcher.CheckSupport(GameVersion.International, Hacks, New List(Of Launcher.Mod), UnsupportingHacks, UnsupportingMods)).Message)
 
         Dim None As New List(Of String)
         Assert.True(Launcher.IsHackRequiredByLauncher(Launcher.LoadedHacks("CustomFiles"), Nothing, "saves", Nothing, Nothing, False, False, None))
