@@ -87,6 +87,72 @@ Partial Public Class Pure3DControl
             Public PrimitiveType As PrimitiveType
             Public Shader As LoadedShader
 
+            ' object constructors
+            Public Sub New(ByVal Mesh As LoadedMesh, ByVal OldPrimGroupChunk As P3D.OldPrimGroupChunk)
+                MyBase.New(Mesh.LoadedFile, Mesh)
+                Me.Mesh = Mesh
+
+                ' shader
+                Try
+                    ' As in the billboard groups, a missing shader is warned about and the group
+                    ' draws without one.
+                    Shader = LoadedFile.Pure3DControl.GetLoadedShader(OldPrimGroupChunk.ShaderName)
+                Catch ex As Exception
+                    LoadedFile.Pure3DControl.OnWarning(Me, ex.Message)
+                    Shader = Nothing
+                End Try
+
+                ' stored vertices, one per position; white where the group has no colours
+                Dim Positions As Vector3() = OldPrimGroupChunk.GetPositionList.Positions
+                Dim NormalList As P3D.NormalListChunk = OldPrimGroupChunk.GetNormalList
+                Dim UVList As P3D.UVListChunk = OldPrimGroupChunk.GetUVList
+                Dim ColourList As P3D.ColourListChunk = OldPrimGroupChunk.GetColourList
+                ReDim StartVertices(Positions.Length - 1)
+                For i As Integer = 0 To Positions.Length - 1
+                    StartVertices(i).Position = Positions(i)
+                    If NormalList IsNot Nothing Then StartVertices(i).Normal = NormalList.Normals(i)
+                    If UVList IsNot Nothing Then StartVertices(i).UV = UVList.UVs(i)
+                    StartVertices(i).Colour = If(ColourList IsNot Nothing, ColourList.Colours(i), Drawing.Color.White).ToArgb
+                Next
+
+                ' indices, weights and matrices, Nothing where the group has none
+                If OldPrimGroupChunk.GetIndexList IsNot Nothing Then Indices = OldPrimGroupChunk.GetIndexList.Indices
+                If OldPrimGroupChunk.GetWeightList IsNot Nothing Then Weights = OldPrimGroupChunk.GetWeightList.Weights
+                If OldPrimGroupChunk.GetMatrixPalette IsNot Nothing Then MatrixPalette = OldPrimGroupChunk.GetMatrixPalette.Matrices
+                If OldPrimGroupChunk.GetMatrixList IsNot Nothing Then MatrixList = OldPrimGroupChunk.GetMatrixList.Matrices
+
+                ' The buffer is drawn from vertex 0 without indices, so the stored vertices are
+                ' expanded through the index list.
+                If Indices IsNot Nothing Then
+                    ReDim Vertices(Indices.Length - 1)
+                    For i As Integer = 0 To Indices.Length - 1
+                        Vertices(i) = StartVertices(Indices(i))
+                    Next
+                Else
+                    Vertices = CType(StartVertices.Clone, Vertex())
+                End If
+
+                Select Case OldPrimGroupChunk.PrimitiveType
+                    Case 0
+                        PrimitiveType = Direct3D.PrimitiveType.TriangleList
+                        PrimitiveCount = Vertices.Length \ 3
+                    Case 1
+                        PrimitiveType = Direct3D.PrimitiveType.TriangleStrip
+                        PrimitiveCount = Vertices.Length - 2
+                    Case 2
+                        PrimitiveType = Direct3D.PrimitiveType.LineList
+                        PrimitiveCount = Vertices.Length \ 2
+                    Case 3
+                        PrimitiveType = Direct3D.PrimitiveType.LineStrip
+                        PrimitiveCount = Vertices.Length - 1
+                    Case Else
+                        LoadedFile.Pure3DControl.OnWarning(Me, "Unrecognised primitive type """ + OldPrimGroupChunk.PrimitiveType.ToString + """.")
+                End Select
+
+                VertexBuffer = New VertexBuffer(GetType(Vertex), Vertices.Length, LoadedFile.Pure3DControl.D3DDevice, Usage.WriteOnly, VertexFormats.None, Pool.Managed)
+                SetVertices()
+            End Sub
+
             ' object subs
             Public Sub SetVertices()
                 ' Uploads the whole Vertices array from offset 0. Rendering reads only the buffer,

@@ -88,7 +88,9 @@ Partial Public Class Pure3DControl
                 Mesh = Scenegraph.LoadedFile.Pure3DControl.GetLoadedDrawable(OldScenegraphDrawableChunk.DrawableName)
                 Me.Matrix = Matrix
                 IsTranslucent = (OldScenegraphDrawableChunk.IsTranslucent <> 0)
-                Me.SortOrder = SortOrder
+                ' The sort order comes from the drawable's sort order child, 0 when it has none.
+                Dim SortOrderChunk As P3D.OldScenegraphSortOrderChunk = OldScenegraphDrawableChunk.GetChildOfType(Of P3D.OldScenegraphSortOrderChunk)(P3D.Chunk.Identifier.OldScenegraphSortOrder, Nothing)
+                If SortOrderChunk IsNot Nothing Then Me.SortOrder = SortOrderChunk.SortOrder
             End Sub
 
             Public Sub Render(ByVal Matrix As Matrix, ByVal ViewPoint As ViewPoint, ByVal ZBufferWriteEnable As Boolean) Implements IRenderable.Render

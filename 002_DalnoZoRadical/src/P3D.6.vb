@@ -455,7 +455,7 @@ Namespace DalnoZo.Radical
             End Sub
         End Class
         Public Class OldScenegraphSortOrderChunk
-            Inherits DataChunk
+            Inherits CompositeDrawableSortOrderChunk ' the same header: one Single, read by LoadedScenegraph
             Public Sub New(ByVal ParentChunk As Chunk)
                 MyBase.New(ParentChunk)
             End Sub

@@ -128,4 +128,19 @@ Public Module Extensions
         Return New Vector3(-Value.X, Value.Y, Value.Z)
     End Function
 #End Region
+#Region "Aligned strings"
+    ''' <summary>
+    ''' Reads NUL-terminated text stored in 4-byte words, at most MaxLength bytes: whole words up to
+    ''' and including the one holding the NUL; returns the text before the NUL.
+    ''' </summary>
+    <Extension()> Public Function ReadAlignedString(ByVal Reader As IO.BinaryReader, ByVal MaxLength As Long) As String
+        Dim Bytes As New List(Of Byte)
+        Do While Bytes.Count < MaxLength
+            Dim Word As Byte() = Reader.ReadBytes(CInt(Math.Min(4, MaxLength - Bytes.Count)))
+            Bytes.AddRange(Word)
+            If Word.Length < 4 OrElse Array.IndexOf(Word, CByte(0)) >= 0 Then Exit Do
+        Loop
+        Return Text.Encoding.ASCII.GetString(Bytes.ToArray).Split(ChrW(0))(0)
+    End Function
+#End Region
 End Module
