@@ -26,4 +26,22 @@ Public Class FileSystemTests
         End Using
         Directory.Delete(Folder, True)
     End Sub
+    <Fact> Public Sub WindowsLibraryResourcesMountAsFolders()
+        Dim Builder As New PEBuilder()
+        Builder.Resources = New Dictionary(Of String, Dictionary(Of String, Byte())) From {
+            {"DATA", New Dictionary(Of String, Byte()) From {{"META.INI", {1, 2}}, {"#10", {3}}}}}
+        Dim Library As String = Path.GetTempFileName()
+        File.WriteAllBytes(Library, Builder.Build())
+        ' As the launcher loads a hack: the library, and its DATA folder as the root of another.
+        Using FS As New DalnoZo.FileSystem()
+            FS.MountWindowsLibrary("", True, FileAttributes.Directory, False, Library, False)
+            Assert.Equal({"DATA"}, FS.GetEntries("", False, False))
+            Using Hack As New DalnoZo.FileSystem()
+                Hack.MountVirtualDirectory("", True, FileAttributes.Directory, False, FS, "DATA", False)
+                Assert.Equal({"#10", "META.INI"}, Hack.GetEntries("", False, False))
+                Assert.Equal(New Byte() {1, 2}, LSPArchiveTests.ReadAll(Hack.Open("Meta.ini", True, False, False, False)))
+            End Using
+        End Using
+        File.Delete(Library)
+    End Sub
 End Class

@@ -32,6 +32,30 @@ Public Class FileSystem : Implements IDisposable
     End Sub
 
     ''' <summary>
+    ''' The Win32 resources of the PE file at LibraryPath: a folder for each resource type (such as
+    ''' "DATA") holding a file for each of its resources, named as PortableExecutable.Resource.ToString.
+    ''' </summary>
+    Public Sub MountWindowsLibrary(ByVal Path As String, ByVal Replace As Boolean, ByVal Attributes As IO.FileAttributes, ByVal Flag As Boolean, ByVal LibraryPath As String, ByVal Flag2 As Boolean)
+        Dim Resources As List(Of PortableExecutable.Resource)
+        Using Stream As New IO.FileStream(LibraryPath, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.Read)
+            Dim Library As New PortableExecutable()
+            Library.LoadFile(Stream)
+            Resources = Library.ReadResources(Stream)
+        End Using
+        Dim Archive As New LSPArchive()
+        For Each Type As PortableExecutable.Resource In Resources
+            Dim Folder As New LSPArchive.DirectoryLSPEntry(Archive, False, Nothing, Type.ToString())
+            For Each Resource As PortableExecutable.Resource In Type.Entries.Where(Function(Entry) Entry.Data IsNot Nothing)
+                Dim Data As New Releasable(Of IO.Stream)(New IO.MemoryStream(Resource.Data))
+                Folder.Entries.Add(New LSPArchive.FileLSPEntry(Archive, False, False, False, False, Nothing, Resource.ToString(), New StreamStreamable(Data)))
+                Data.Release()
+            Next
+            Archive.Root.Entries.Add(Folder)
+        Next
+        AddMount(Path, Replace, New LSPMount(Archive.Root, True))
+    End Sub
+
+    ''' <summary>
     ''' SourcePath of Source, as it is when read; Source stays owned by the caller.
     ''' </summary>
     Public Sub MountVirtualDirectory(ByVal Path As String, ByVal Replace As Boolean, ByVal Attributes As IO.FileAttributes, ByVal Flag As Boolean, ByVal Source As FileSystem, ByVal SourcePath As String, ByVal Flag2 As Boolean)
