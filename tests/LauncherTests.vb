@@ -44,11 +44,12 @@ Public Class LauncherTests
     End Sub
 
     ''' <summary>
-    ''' Loads hacks as one combined hack folder, one subfolder per hack; the extra Meta.ini lines go to every hack.
+    ''' Loads hacks as the DATA tree of one combined hack file; the extra Meta.ini lines go to every hack.
     ''' </summary>
     Private Function LoadHacks(ByVal Hacks As String(), Optional ByVal Extra As String = "") As List(Of Launcher.ResourceLoadError)
+        WriteFile("hacks/Meta.ini", Lines("[Miscellaneous]|RequiredLauncher=1.25.2|Hack=" & String.Join("|Hack=", Hacks)))
         For Each Name As String In Hacks
-            WriteFile("hacks/" & Name & "/Meta.ini", "[Miscellaneous]" & vbLf & "RequiredLauncher=1.25.2" & vbLf & "InternalName=" & Name & vbLf & "ResourceRequire=1" & vbLf & Extra.Replace("|", vbLf))
+            WriteFile("hacks/" & Name & ".ini", Lines("[Miscellaneous]|InternalName=" & Name & "|ResourceRequire=1|" & Extra))
         Next
         Dim Errors As New List(Of Launcher.ResourceLoadError)
         Using FileSystem As New DalnoZo.FileSystem

@@ -37,22 +37,38 @@ Partial Public Class Launcher
 
 #Region "Hacks"
     ''' <summary>
-    ''' A hack file whose DATA tree has no Meta.ini at its root is a combined hack: each folder holding a Meta.ini is one
-    ''' hack, named after the folder. Returns False for a single hack, which the caller loads from the root Meta.ini.
+    ''' A hack file is combined when the Meta.ini at the root of its DATA tree lists the hacks it holds with Hack keys.
+    ''' Each is loaded from "Name.ini" beside it, with the RequiredLauncher keys of that Meta.ini on top of its own.
+    ''' Returns False for a single hack, which the caller loads from the root Meta.ini.
     ''' </summary>
     Public Function LoadHacks(ByVal Name As String, ByVal Path As String, ByVal Errors As List(Of ResourceLoadError), ByVal BeforeLoadCallback As Action(Of String), _
                               ByVal OldMode As OldMode, ByVal FileSystem As DalnoZo.FileSystem, ByVal PortableExecutable As DalnoZo.PortableExecutable, ByVal DLLsPath As String) As Boolean
-        If FileSystem.Exists("Meta.ini", True, False, False, False) Then Return False
+        Dim MetaFile As New INIFile
+        Try
+            Using Reader As New StreamReader(FileSystem.Open("Meta.ini", True, False, False, False), Encoding.Default)
+                MetaFile.Load(Reader, INIFile.DuplicatePropertyKeyAction.Duplicate, INIFile.DuplicateSectionNameAction.Duplicate, False, False, True, False, True, True, True, True)
+            End Using
+        Catch ex As Exception
+            ' LoadHack reports what is wrong with the file.
+            Return False
+        End Try
+        Dim MiscellaneousSection As INIFile.Section = MetaFile.GetSection("Miscellaneous", False, False)
+        Dim HackProperty As INIFile.Section.Property = If(MiscellaneousSection Is Nothing, Nothing, MiscellaneousSection.GetProperty("Hack", False, False))
+        If HackProperty Is Nothing Then Return False
 
-        Dim Combined As Boolean = False
-        For Each Entry As String In FileSystem.GetEntries("", False, False)
-            If FileSystem.Exists(Entry & "/Meta.ini", True, False, False, False) Then
-                Combined = True
-                If BeforeLoadCallback IsNot Nothing Then BeforeLoadCallback(Entry)
-                LoadHack(Entry, Path, Errors, OldMode, FileSystem, DLLsPath, Entry & "/Meta.ini", True, Nothing)
-            End If
-        Next
-        Return Combined
+        Dim RequiredLaunchers As New List(Of Version)
+        Try
+            Hack.LoadRequiredLaunchers(MiscellaneousSection, RequiredLaunchers)
+        Catch ex As Exception
+            Errors.Add(New ResourceLoadError(LanguageLocalisation.ApplyFormat("Could not load the hack '{0}'. {1}", Name, ex.Message), Path, False))
+            Return True
+        End Try
+        Do Until HackProperty Is Nothing
+            If BeforeLoadCallback IsNot Nothing Then BeforeLoadCallback(HackProperty.Value)
+            LoadHack(HackProperty.Value, Path, Errors, OldMode, FileSystem, DLLsPath, HackProperty.Value & ".ini", True, RequiredLaunchers)
+            HackProperty = HackProperty.GetNextDuplicateProperty(False)
+        Loop
+        Return True
     End Function
 
     ''' <summary>
