@@ -47,9 +47,9 @@ Public Class LauncherTests
     ''' Loads hacks as the DATA tree of one combined hack file; the extra Meta.ini lines go to every hack.
     ''' </summary>
     Private Function LoadHacks(ByVal Hacks As String(), Optional ByVal Extra As String = "") As List(Of Launcher.ResourceLoadError)
-        WriteFile("hacks/Meta.ini", Lines("[Miscellaneous]|RequiredLauncher=1.25.2|Hack=" & String.Join("|Hack=", Hacks)))
+        WriteFile("hacks/Meta.ini", Lines("[Miscellaneous]|RequiredLauncher=1.25.2"))
         For Each Name As String In Hacks
-            WriteFile("hacks/" & Name & ".ini", Lines("[Miscellaneous]|InternalName=" & Name & "|ResourceRequire=1|" & Extra))
+            WriteFile("hacks/" & Name & "/Meta.ini", Lines("[Miscellaneous]|InternalName=" & Name & "|ResourceRequire=1|" & Extra))
         Next
         Dim Errors As New List(Of Launcher.ResourceLoadError)
         Using FileSystem As New DalnoZo.FileSystem

@@ -37,37 +37,33 @@ Partial Public Class Launcher
 
 #Region "Hacks"
     ''' <summary>
-    ''' A hack file is combined when the Meta.ini at the root of its DATA tree lists the hacks it holds with Hack keys.
-    ''' Each is loaded from "Name.ini" beside it, with the RequiredLauncher keys of that Meta.ini on top of its own.
+    ''' A hack file is combined when the root of its DATA tree holds one folder per inner hack, each with its Meta.ini; the
+    ''' folder's name is the hack's name. The RequiredLauncher keys of a Meta.ini at that root count for every inner hack.
     ''' Returns False for a single hack, which the caller loads from the root Meta.ini.
     ''' </summary>
     Public Function LoadHacks(ByVal Name As String, ByVal Path As String, ByVal Errors As List(Of ResourceLoadError), ByVal BeforeLoadCallback As Action(Of String), _
                               ByVal OldMode As OldMode, ByVal FileSystem As DalnoZo.FileSystem, ByVal PortableExecutable As DalnoZo.PortableExecutable, ByVal DLLsPath As String) As Boolean
-        Dim MetaFile As New INIFile
-        Try
-            Using Reader As New StreamReader(FileSystem.Open("Meta.ini", True, False, False, False), Encoding.Default)
-                MetaFile.Load(Reader, INIFile.DuplicatePropertyKeyAction.Duplicate, INIFile.DuplicateSectionNameAction.Duplicate, False, False, True, False, True, True, True, True)
-            End Using
-        Catch ex As Exception
-            ' LoadHack reports what is wrong with the file.
-            Return False
-        End Try
-        Dim MiscellaneousSection As INIFile.Section = MetaFile.GetSection("Miscellaneous", False, False)
-        Dim HackProperty As INIFile.Section.Property = If(MiscellaneousSection Is Nothing, Nothing, MiscellaneousSection.GetProperty("Hack", False, False))
-        If HackProperty Is Nothing Then Return False
+        Dim Folders As List(Of String) = FileSystem.GetEntries("", False, False).Where(Function(Entry) FileSystem.Exists(Entry & "/Meta.ini", True, False, False, False)).ToList()
+        If Folders.Count = 0 Then Return False
 
         Dim RequiredLaunchers As New List(Of Version)
         Try
-            Hack.LoadRequiredLaunchers(MiscellaneousSection, RequiredLaunchers)
+            If FileSystem.Exists("Meta.ini", True, False, False, False) Then
+                Dim MetaFile As New INIFile
+                Using Reader As New StreamReader(FileSystem.Open("Meta.ini", True, False, False, False), Encoding.Default)
+                    MetaFile.Load(Reader, INIFile.DuplicatePropertyKeyAction.Duplicate, INIFile.DuplicateSectionNameAction.Duplicate, False, False, True, False, True, True, True, True)
+                End Using
+                Dim MiscellaneousSection As INIFile.Section = MetaFile.GetSection("Miscellaneous", False, False)
+                If MiscellaneousSection IsNot Nothing Then Hack.LoadRequiredLaunchers(MiscellaneousSection, RequiredLaunchers)
+            End If
         Catch ex As Exception
             Errors.Add(New ResourceLoadError(LanguageLocalisation.ApplyFormat("Could not load the hack '{0}'. {1}", Name, ex.Message), Path, False))
             Return True
         End Try
-        Do Until HackProperty Is Nothing
-            If BeforeLoadCallback IsNot Nothing Then BeforeLoadCallback(HackProperty.Value)
-            LoadHack(HackProperty.Value, Path, Errors, OldMode, FileSystem, DLLsPath, HackProperty.Value & ".ini", True, RequiredLaunchers)
-            HackProperty = HackProperty.GetNextDuplicateProperty(False)
-        Loop
+        For Each Folder As String In Folders
+            If BeforeLoadCallback IsNot Nothing Then BeforeLoadCallback(Folder)
+            LoadHack(Folder, Path, Errors, OldMode, FileSystem, DLLsPath, Folder & "/Meta.ini", True, RequiredLaunchers)
+        Next
         Return True
     End Function
 

@@ -34,6 +34,7 @@ Public Class FileSystem : Implements IDisposable
     ''' <summary>
     ''' The Win32 resources of the PE file at LibraryPath: a folder for each resource type (such as
     ''' "DATA") holding a file for each of its resources, named as PortableExecutable.Resource.ToString.
+    ''' A "/" or "\" in a resource name makes folders: "Inner/Meta.ini" is Meta.ini in the folder Inner.
     ''' </summary>
     Public Sub MountWindowsLibrary(ByVal Path As String, ByVal Replace As Boolean, ByVal Attributes As IO.FileAttributes, ByVal Flag As Boolean, ByVal LibraryPath As String, ByVal Flag2 As Boolean)
         Dim Resources As List(Of PortableExecutable.Resource)
@@ -47,7 +48,17 @@ Public Class FileSystem : Implements IDisposable
             Dim Folder As New LSPArchive.DirectoryLSPEntry(Archive, False, Nothing, Type.ToString())
             For Each Resource As PortableExecutable.Resource In Type.Entries.Where(Function(Entry) Entry.Data IsNot Nothing)
                 Dim Data As New Releasable(Of IO.Stream)(New IO.MemoryStream(Resource.Data))
-                Folder.Entries.Add(New LSPArchive.FileLSPEntry(Archive, False, False, False, False, Nothing, Resource.ToString(), New StreamStreamable(Data)))
+                Dim Names As String() = Resource.ToString().Split({"/"c, "\"c}, StringSplitOptions.RemoveEmptyEntries)
+                Dim Parent As LSPArchive.DirectoryLSPEntry = Folder
+                For I As Integer = 0 To Names.Length - 2
+                    Dim Child As LSPArchive.DirectoryLSPEntry = DirectCast(LSPUT.FindEntry(Parent, Names(I), False, False, True), LSPArchive.DirectoryLSPEntry)
+                    If Child Is Nothing Then
+                        Child = New LSPArchive.DirectoryLSPEntry(Archive, False, Nothing, Names(I))
+                        Parent.Entries.Add(Child)
+                    End If
+                    Parent = Child
+                Next
+                Parent.Entries.Add(New LSPArchive.FileLSPEntry(Archive, False, False, False, False, Nothing, Names.Last(), New StreamStreamable(Data)))
                 Data.Release()
             Next
             Archive.Root.Entries.Add(Folder)
