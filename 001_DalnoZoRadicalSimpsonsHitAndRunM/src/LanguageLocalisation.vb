@@ -9,8 +9,8 @@ Public Module LanguageLocalisation
     Private Translations As Dictionary(Of String, String) = Nothing
 
     ''' <summary>
-    ''' Loads a language file: an INI file whose "Text" section has one English text = translation per line. Nothing
-    ''' goes back to English.
+    ''' Loads a language file: an INI file whose "Text" section has one English text = translation per line; a file
+    ''' without that section is no language file. Nothing goes back to English.
     ''' </summary>
     Friend Sub Load(ByVal Path As String)
         If Path Is Nothing Then
@@ -23,11 +23,10 @@ Public Module LanguageLocalisation
         End Using
         Dim Result As New Dictionary(Of String, String)
         Dim TextSection As INIFile.Section = Language.GetSection("Text", False, False)
-        If TextSection IsNot Nothing Then
-            For Each [Property] As INIFile.Section.Property In TextSection.Properties
-                Result([Property].Key) = [Property].Value
-            Next
-        End If
+        If TextSection Is Nothing Then Throw New Exception(ApplyFormat("Could not find '{0}' section in '{1}'.", "Text", IO.Path.GetFileName(Path)))
+        For Each [Property] As INIFile.Section.Property In TextSection.Properties
+            Result([Property].Key) = [Property].Value
+        Next
         Translations = Result
     End Sub
 
