@@ -76,7 +76,7 @@ Public Class UpdateChecker
             ElseIf VersionType = 1 Then
                 RaiseEvent Completed(Nothing, Info2)
             ElseIf VersionType = 0 Then
-                If LauncherConfig.PublicTesting = True Then
+                If LauncherConfig.PublicTesting IsNot Nothing Then
                 End If
             End If
         Finally

@@ -98,7 +98,7 @@ Public NotInheritable Class WebRequests
             Catch ex As Exception
                 If Not Cancelled Then Failure = ex
             End Try
-            Dim Raise As Action = Sub() RaiseEvent Over(Completed, Failure)
+            Dim Raise As Action = Sub() RaiseEvent Over(Completed AndAlso Not Cancelled, Failure)
             If EventCallback IsNot Nothing Then EventCallback(Raise) Else Raise()
         End Sub
 #End Region

@@ -3,8 +3,8 @@ Imports System.Threading
 
 ''' <summary>
 ''' Stand-in for the launcher's update server (UpdateChecker's default URL): an HTTP server on
-''' 127.0.0.1 that answers UpdateChecker's GET "?version=2[&amp;downloadURL]" in the LSU1 layout that
-''' UpdateChecker.OnOver reads. It takes the client's version from the User-Agent
+''' 127.0.0.1 that answers UpdateChecker's GET "?version=2[&amp;downloadURL]" in the LSU1 layout (or the
+''' legacy LSUC one) that UpdateChecker.OnOver reads. It takes the client's version from the User-Agent
 ''' ("...ModLauncher/&lt;version&gt; ...") and answers "up to date" (1) or, when Latest is newer,
 ''' "update available" (2) with the fields below.
 ''' </summary>
@@ -21,6 +21,12 @@ Public Class UpdateServer
     Public DownloadURL As String = Nothing
     Public Title As String = Nothing
     Public ChangelogURL As String = Nothing
+    ''' <summary>Answers in the legacy LSUC layout: no format version, edition, flags or later fields.</summary>
+    Public Legacy As Boolean = False
+    ''' <summary>The status code of each answer; the body is sent whatever it is.</summary>
+    Public StatusCode As Integer = 200
+    ''' <summary>When 0 or more, each body is cut after that many bytes (an answer broken off).</summary>
+    Public Length As Integer = -1
 
     Private Listener As HttpListener = Nothing
 
@@ -61,8 +67,9 @@ Public Class UpdateServer
                 If Answer Is Nothing Then
                     Context.Response.StatusCode = 400
                 Else
+                    Context.Response.StatusCode = StatusCode
                     Context.Response.ContentType = "application/octet-stream"
-                    Context.Response.OutputStream.Write(Answer, 0, Answer.Length)
+                    Context.Response.OutputStream.Write(Answer, 0, If(Length >= 0, Math.Min(Length, Answer.Length), Answer.Length))
                 End If
             Catch ex As Exception
                 Context.Response.StatusCode = 500
@@ -85,6 +92,13 @@ Public Class UpdateServer
         Dim WantsDownloadURL As Boolean = Array.IndexOf(Query.TrimStart("?"c).Split("&"c), "downloadURL") >= 0
 
         Using Stream As New MemoryStream(), Writer As New BinaryWriter(Stream)
+            If Legacy Then
+                Writer.Write(Encoding.ASCII.GetBytes("LSUC"))
+                Writer.Write(CByte(If(Client >= Latest, 1, 2)))
+                If Client < Latest Then WriteString(Writer, Format(Latest)) : WriteString(Writer, DownloadsURL)
+                Writer.Flush()
+                Return Stream.ToArray()
+            End If
             Writer.Write(Encoding.ASCII.GetBytes("LSU1"))
             Writer.Write(2UI)
             If Client >= Latest Then
