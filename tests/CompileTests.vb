@@ -34,8 +34,8 @@ Public Class CompileTests
     ''' The CustomFiles hack, loaded as the host does from a combined hack file's tree; it claims the CustomFiles folder.
     ''' </summary>
     Private Sub LoadCustomFilesHack()
-        WriteFile("hacks/Meta.ini", "[Miscellaneous]|RequiredLauncher=1.25.2|Hack=CustomFiles")
-        WriteFile("hacks/CustomFiles.ini", "[Miscellaneous]|InternalName=CustomFiles|ResourceRequire=1|SupportedFolder=CustomFiles")
+        WriteFile("hacks/Meta.ini", "[Miscellaneous]|RequiredLauncher=1.25.2")
+        WriteFile("hacks/CustomFiles/Meta.ini", "[Miscellaneous]|InternalName=CustomFiles|ResourceRequire=1|SupportedFolder=CustomFiles")
         Dim Errors As New List(Of Launcher.ResourceLoadError)
         Using FileSystem As New DalnoZo.FileSystem
             FileSystem.MountPhysicalDirectory("", True, FileAttributes.Directory, False, Path.Combine(Root, "hacks"), False)
