@@ -37,12 +37,10 @@ Public NotInheritable Class Encryption
     ''' Encrypts what is written to it into Inner, or decrypts what is read from Inner. Positions
     ''' count from Inner's position when this stream is created. Seekable when Inner is.
     ''' </summary>
-    Public Class Stream : Inherits UnclosableStream
+    Public Class Stream : Inherits SubStream
 #Region "Variablen"
         Private ReadOnly Mode As Security.Cryptography.CryptoStreamMode
         Private ReadOnly CloseInner As Boolean
-        Private ReadOnly Start As Long
-        Private Pos As Long
 #End Region
 #Region "Constructor"
         ''' <param name="CloseInner">Whether disposing this stream disposes Inner.</param>
@@ -50,7 +48,6 @@ Public NotInheritable Class Encryption
             MyBase.New(Inner)
             Me.Mode = Mode
             Me.CloseInner = CloseInner
-            If Inner.CanSeek Then Start = Inner.Position
         End Sub
 #End Region
 #Region "Methodes"
@@ -66,36 +63,11 @@ Public NotInheritable Class Encryption
             End Get
         End Property
 
-        Public Overrides ReadOnly Property Length As Long
-            Get
-                Return Inner.Length - Start
-            End Get
-        End Property
-
-        Public Overrides Property Position As Long
-            Get
-                Return Pos
-            End Get
-            Set(ByVal Value As Long)
-                Inner.Position = Start + Value
-                Pos = Value
-            End Set
-        End Property
-
-        Public Overrides Function Seek(ByVal Offset As Long, ByVal Origin As IO.SeekOrigin) As Long
-            Select Case Origin
-                Case IO.SeekOrigin.Begin : Position = Offset
-                Case IO.SeekOrigin.Current : Position = Pos + Offset
-                Case Else : Position = Length + Offset
-            End Select
-            Return Pos
-        End Function
-
         Public Overrides Function Read(ByVal Buffer() As Byte, ByVal Offset As Integer, ByVal Count As Integer) As Integer
             If Not CanRead Then Throw New NotSupportedException()
-            Dim Result As Integer = Inner.Read(Buffer, Offset, Count)
-            Apply(Buffer, Offset, Result, Pos)
-            Pos += Result
+            Dim Start As Long = Position
+            Dim Result As Integer = MyBase.Read(Buffer, Offset, Count)
+            Apply(Buffer, Offset, Result, Start)
             Return Result
         End Function
 
@@ -103,9 +75,8 @@ Public NotInheritable Class Encryption
             If Not CanWrite Then Throw New NotSupportedException()
             Dim Data(Count - 1) As Byte
             Array.Copy(Buffer, Offset, Data, 0, Count)
-            Apply(Data, 0, Count, Pos)
-            Inner.Write(Data, 0, Count)
-            Pos += Count
+            Apply(Data, 0, Count, Position)
+            MyBase.Write(Data, 0, Count)
         End Sub
 
         Protected Overrides Sub Dispose(ByVal Disposing As Boolean)

@@ -3,9 +3,11 @@
 ''' conventions, depth 0 to 1). Each plane's normal points inwards.
 ''' </summary>
 Public Class Frustum
+#Region "Variablen"
     Private Normals(5) As Vector3
     Private Distances(5) As Single
-
+#End Region
+#Region "Methodes"
     ''' <summary>
     ''' Sets the planes from a combined world/view/projection matrix.
     ''' </summary>
@@ -34,4 +36,5 @@ Public Class Frustum
         Next
         Return True
     End Function
+#End Region
 End Class

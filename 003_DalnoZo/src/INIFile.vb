@@ -34,9 +34,9 @@ Public Class INIFile
         ''' <summary>
         ''' Comment and blank lines before the section's header.
         ''' </summary>
-        Public Lines As New List(Of String)
+        Friend Lines As New List(Of String)
         ''' <summary>
-        ''' The next section of the same name, set when the file is loaded or the section created.
+        ''' The next section of the same name, set when the file is loaded.
         ''' </summary>
         Friend NextDuplicate As Section
 
@@ -47,7 +47,7 @@ Public Class INIFile
             ''' <summary>
             ''' Comment and blank lines before the property.
             ''' </summary>
-            Public Lines As New List(Of String)
+            Friend Lines As New List(Of String)
 
             ''' <summary>
             ''' Creates a property of Section without adding it to Section.Properties.
@@ -150,7 +150,7 @@ Public Class INIFile
     ''' <summary>
     ''' Comment and blank lines after the last property.
     ''' </summary>
-    Public TrailingLines As New List(Of String)
+    Friend TrailingLines As New List(Of String)
 #End Region
 #Region "Methods"
     ''' <summary>

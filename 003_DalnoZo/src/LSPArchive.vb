@@ -14,7 +14,7 @@ Public Class LSPArchive : Implements IDisposable
 #End Region
 #Region "Variablen"
     Private Const Magic As Integer = &H4150534C
-    Public Version As Integer = 5
+    Private Version As Integer = 5
     Public ReadOnly Root As DirectoryLSPEntry
 #End Region
 #Region "Constructor"

@@ -74,7 +74,7 @@ End Class
 ''' A file on disk as an IStreamable.
 ''' </summary>
 Public Class StreamableFile : Implements IStreamable
-    Public ReadOnly Path As String
+    Private ReadOnly Path As String
 
     Public Sub New(ByVal Path As String)
         Me.Path = Path

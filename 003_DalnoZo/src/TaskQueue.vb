@@ -3,15 +3,17 @@
 ''' actions wait in the queue.
 ''' </summary>
 Public Class TaskQueue
+#Region "Variablen"
     Private ReadOnly Owner As Control
     Private ReadOnly Tasks As New Queue(Of Action)
     Private Paused As Boolean = False
-
+#End Region
+#Region "Constructor"
     ''' <param name="Owner">A control with a handle, e.g. WebRequests.GetMessageForm().</param>
     Public Sub New(ByVal Owner As Control)
         Me.Owner = Owner
     End Sub
-
+#End Region
 #Region "Methodes"
     ''' <summary>
     ''' Queues an action; it runs on the owner's thread unless the queue is paused. Any thread may

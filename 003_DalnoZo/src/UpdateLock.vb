@@ -3,9 +3,10 @@
 ''' until Unlock has been called as many times as the count it was created with.
 ''' </summary>
 Public Class UpdateLock
+#Region "Variablen"
     Private Count As Integer
-
-#Region "Constructors"
+#End Region
+#Region "Constructor"
     ''' <param name="Count">How many Unlock calls it takes to unlock.</param>
     Public Sub New(ByVal Count As Integer)
         Me.Count = Count

@@ -38,11 +38,11 @@ Public Class WindowsIcon
         End Sub
     End Class
 #End Region
-
+#Region "Variablen"
     Public ImageType As ImageTypes
     Public ReadOnly Entries As New List(Of Entry)
-
-#Region "Constructors"
+#End Region
+#Region "Constructor"
     Public Sub New(ByVal ImageType As ImageTypes)
         Me.ImageType = ImageType
     End Sub
