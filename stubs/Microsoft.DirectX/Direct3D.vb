@@ -91,7 +91,6 @@ Namespace Direct3D
     End Enum
 
     Public Enum Pool
-        [Default] = 0
         Managed = 1
     End Enum
 

@@ -115,7 +115,6 @@ Namespace DalnoZo.Radical.Simpsons.HitAndRun
         Public Function GetVersionName(ByVal Version As GameVersion) As String
             Select Case Version
                 Case GameVersion.BestSellerSeries : Return "Best Seller Series version"
-                Case GameVersion.Unknown : Return "unknown version"
                 Case Else : Return Version.ToString() & " version"
             End Select
         End Function
