@@ -108,7 +108,7 @@ Partial Public Class Launcher
             ' A hack that is also shown as a mod gets its mod, loaded from the same tree.
             If NewHack.IsMod Then
                 Dim HackMod As New [Mod](Me, Name, Path, NewHack, False)
-                Dim Folder As String = System.IO.Path.GetDirectoryName(MetaPath.Replace("/", "\")).Replace("\", "/")
+                Dim Folder As String = System.IO.Path.GetDirectoryName(MetaPath).Replace("\", "/")
                 Using ModFileSystem As New DalnoZo.FileSystem
                     ModFileSystem.MountVirtualDirectory("", True, FileAttributes.Directory, False, FileSystem, Folder, False)
                     If HackMod.Load(ModFileSystem, MetaFile, MiscellaneousSection, False, False, ScanFilesMode.None) Then NewHack.Mod2 = HackMod

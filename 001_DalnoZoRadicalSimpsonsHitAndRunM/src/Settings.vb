@@ -2,7 +2,7 @@
 ''' The launcher's settings file: sections of keys. A key may hold a Boolean value or be present as a flag.
 ''' </summary>
 Public Class Settings
-    Public ReadOnly File As INIFile
+    Private ReadOnly File As INIFile
 
     Public Sub New(ByVal File As INIFile)
         Me.File = File

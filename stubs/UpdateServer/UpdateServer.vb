@@ -82,7 +82,7 @@ Public Class UpdateServer
     ''' <summary>
     ''' The answer body for a request, or Nothing when the User-Agent holds no launcher version.
     ''' </summary>
-    Public Function GetAnswer(ByVal UserAgent As String, ByVal Query As String) As Byte()
+    Private Function GetAnswer(ByVal UserAgent As String, ByVal Query As String) As Byte()
         Dim Match = Regex.Match(If(UserAgent, ""), "ModLauncher/(\d+(\.\d+)*)")
         If Not Match.Success Then Return Nothing
         Dim Client As Version = Version.Parse(If(Match.Groups(2).Success, Match.Groups(1).Value, Match.Groups(1).Value & ".0"))

@@ -79,13 +79,11 @@ void GetSystemInfo(SYSTEM_INFO *info)
 #endif
 }
 
-/* There are no icon handles on this platform: no icons extracted. Mono looks the name up without a
- * suffix first, Windows callers with W. */
-uint32_t ExtractIconExW(const void *file, int32_t index, void **large, void **small, uint32_t count)
+/* There are no icon handles on this platform: no icons extracted. */
+uint32_t ExtractIconEx(const void *file, int32_t index, void **large, void **small, uint32_t count)
 {
     return 0;
 }
-uint32_t ExtractIconEx(const void *, int32_t, void **, void **, uint32_t) __attribute__((alias("ExtractIconExW")));
 
 /* No handle from ExtractIconEx exists, so none can be destroyed: FALSE. */
 int32_t DestroyIcon(void *icon)
