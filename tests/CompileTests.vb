@@ -63,10 +63,7 @@ Public Class CompileTests
     End Function
 
     Private Shared Function Read(ByVal Archive As LSPArchive, ByVal Name As String) As Byte()
-        Using Input As Stream = DirectCast(LSPUT.FindEntry(Archive.Root, Name, False, True, False), LSPArchive.FileLSPEntry).Open(), Output As New MemoryStream
-            Input.CopyTo(Output)
-            Return Output.ToArray()
-        End Using
+        Return LSPArchiveTests.ReadAll(DirectCast(LSPUT.FindEntry(Archive.Root, Name, False, True, False), LSPArchive.FileLSPEntry).Open())
     End Function
 
     Private Shared Function ReadText(ByVal Archive As LSPArchive, ByVal Name As String) As String

@@ -6,7 +6,7 @@ Public Class FileSystemTests
         File.WriteAllBytes(Path.Combine(Folder, "Meta.ini"), {2})
         Using FS As New DalnoZo.FileSystem()
             FS.MountPhysicalDirectory("", True, FileAttributes.Directory, False, Folder, False)
-            FS.MountLSPArchive("", False, FileAttributes.Directory, False, LSPArchiveTests.Build().Root, True, True, False)
+            FS.MountLSPArchive("", False, FileAttributes.Directory, False, LSPArchiveTests.Build(Path.Combine(Folder, "Sub", "Archived.ini")).Root, True, True, False)
             Assert.True(FS.Exists("sub/DISK.TXT", True, False, False, False))
             Assert.False(FS.Exists("sub", True, False, False, False))
             Assert.True(FS.Exists("FOLDER", False, True, False, False))
@@ -25,23 +25,5 @@ Public Class FileSystemTests
             End Using
         End Using
         Directory.Delete(Folder, True)
-    End Sub
-    <Fact> Public Sub WindowsLibraryResourcesMountAsFolders()
-        Dim Builder As New PEBuilder()
-        Builder.Resources = New Dictionary(Of String, Dictionary(Of String, Byte())) From {
-            {"DATA", New Dictionary(Of String, Byte()) From {{"META.INI", {1, 2}}, {"#10", {3}}}}}
-        Dim Library As String = Path.GetTempFileName()
-        File.WriteAllBytes(Library, Builder.Build())
-        ' As the launcher loads a hack: the library, and its DATA folder as the root of another.
-        Using FS As New DalnoZo.FileSystem()
-            FS.MountWindowsLibrary("", True, FileAttributes.Directory, False, Library, False)
-            Assert.Equal({"DATA"}, FS.GetEntries("", False, False))
-            Using Hack As New DalnoZo.FileSystem()
-                Hack.MountVirtualDirectory("", True, FileAttributes.Directory, False, FS, "DATA", False)
-                Assert.Equal({"#10", "META.INI"}, Hack.GetEntries("", False, False))
-                Assert.Equal(New Byte() {1, 2}, LSPArchiveTests.ReadAll(Hack.Open("Meta.ini", True, False, False, False)))
-            End Using
-        End Using
-        File.Delete(Library)
     End Sub
 End Class

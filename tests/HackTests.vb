@@ -127,7 +127,8 @@ Public Class HackTests
         Dim A = LoadMod("A", "Meta.ini", "[Miscellaneous]|RequiredHack=CustomFiles", "C.ini", "", "CustomFiles/sound/a.ogg", "")
         Dim B = LoadMod("B", "Meta.ini", "[Miscellaneous]|RequiredHack=CustomFiles", "B/x", "", "CustomFiles/sound/a.rsd", "")
         Assert.Equal({"The file 'sound\a.rsd' (with the file 'sound\a.ogg')."}, Launcher.GetModConflicts(A, B))
-        ' A root folder that needs the hack, and a required hack none of whose files is there.
+        ' A root file or folder that needs the hack, and a required hack none of whose files is there.
+        Assert.Equal("'A.ini' exists but 'CustomFiles' is not specified as a required hack.", Assert.Throws(Of Exception)(Function() LoadMod("M0", "Meta.ini", "[Miscellaneous]", "A.ini", "")).Message)
         Assert.Equal("A folder named 'B' exists but 'CustomFiles' is not specified as a required hack.", Assert.Throws(Of Exception)(Function() LoadMod("M1", "Meta.ini", "[Miscellaneous]", "B/x", "")).Message)
         Assert.Equal("'C.ini', 'B' does not exist but 'CustomFiles' is specified as a required hack.", Assert.Throws(Of Exception)(Function() LoadMod("M2", "Meta.ini", "[Miscellaneous]|RequiredHack=CustomFiles", "CustomFiles/a", "")).Message)
     End Sub

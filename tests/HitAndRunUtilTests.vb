@@ -1,8 +1,16 @@
 Imports HitAndRun = DalnoZo.Radical.Simpsons.HitAndRun
 
 Public Class HitAndRunUtilTests
+    Implements IDisposable
+
+    Private ReadOnly Folder As String = Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), "HitAndRunUtilTests" & Guid.NewGuid().ToString("N"))).FullName
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Directory.Delete(Folder, True)
+    End Sub
+
     ' A small i386 image with the two probe words DetectVersion reads, at RVAs &H195BFF and &H9520.
-    Private Shared Function MakeGame(ByVal Probe As UInteger, ByVal Probe2 As UInteger, Optional ByVal Dll As Boolean = False) As String
+    Private Function MakeGame(ByVal Probe As UInteger, ByVal Probe2 As UInteger, Optional ByVal Dll As Boolean = False) As String
         Dim Builder As New PEBuilder()
         If Dll Then Builder.Characteristics = &H2102
         Dim Text(&H103) As Byte, Data(&H23) As Byte
@@ -10,7 +18,7 @@ Public Class HitAndRunUtilTests
         BitConverter.GetBytes(Probe2).CopyTo(Data, &H20)
         Builder.AddSection(".data", &H9500, Data)
         Builder.AddSection(".text", &H195B00, Text)
-        Dim Path As String = IO.Path.Combine(IO.Path.GetTempPath(), String.Format("Game{0:X8}{1:X8}{2}.exe", Probe, Probe2, Dll))
+        Dim Path As String = IO.Path.Combine(Folder, String.Format("Game{0:X8}{1:X8}{2}.exe", Probe, Probe2, Dll))
         File.WriteAllBytes(Path, Builder.Build())
         Return Path
     End Function

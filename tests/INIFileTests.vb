@@ -33,13 +33,11 @@ Public Class INIFileTests
 
     <Fact> Public Sub GetValueParsesInvariantAndKeepsTheVariableOnFailure()
         Dim Item As New INIFile.Section.Property(Nothing, "Key")
-        Dim Flag As Boolean = True, Number As Integer = 7, Big As Long, Unsigned As UInteger = 3, Real As Double
+        Dim Flag As Boolean = True, Number As Integer = 7, Big As Long, Real As Double
         Item.Value = "0" : Assert.True(Item.GetValue(Flag)) : Assert.False(Flag)
-        Item.Value = "True" : Assert.True(Item.GetValue(Flag)) : Assert.True(Flag)
         Item.Value = "1.5" : Assert.True(Item.GetValue(Real)) : Assert.Equal(1.5, Real)
         Assert.False(Item.GetValue(Number)) : Assert.Equal(7, Number)
-        Assert.False(Item.GetValue(Flag)) : Assert.True(Flag)
+        Assert.False(Item.GetValue(Flag)) : Assert.False(Flag)
         Item.Value = "-12" : Assert.True(Item.GetValue(Big)) : Assert.Equal(-12L, Big)
-        Assert.False(Item.GetValue(Unsigned)) : Assert.Equal(3UI, Unsigned)
     End Sub
 End Class

@@ -1,6 +1,14 @@
 Imports System.Security.Cryptography
 
 Public Class LSPArchiveTests
+    Implements IDisposable
+
+    Private ReadOnly MetaPath As String = Path.GetTempFileName()
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        File.Delete(MetaPath)
+    End Sub
+
     Private Class Payload : Implements ICopyable
         Public Sub CopyTo(ByVal Stream As Stream) Implements ICopyable.CopyTo
             Stream.Write({7, 8, 9}, 0, 3)
@@ -24,8 +32,8 @@ Public Class LSPArchiveTests
     Private Shared ReadOnly Dated As New Date(2020, 1, 2, 3, 4, 5, DateTimeKind.Utc)
 
     ''' <summary>Folder (hidden, dated) with a.txt (read-only, from a stream), Copy.bin (an ICopyable)
-    ''' and Meta.ini (a file on disk).</summary>
-    Friend Shared Function Build() As LSPArchive
+    ''' and Meta.ini (the file MetaPath, written here).</summary>
+    Friend Shared Function Build(ByVal MetaPath As String) As LSPArchive
         Dim Archive As New LSPArchive(5, False, False, 0, 512, LSPArchive.NameFormats.None)
         Dim Data As New Releasable(Of Stream)(New MemoryStream({1, 2, 3}))
         Dim Folder As New LSPArchive.DirectoryLSPEntry(Archive, True, Dated, "Folder")
@@ -33,7 +41,6 @@ Public Class LSPArchiveTests
         Data.Release()
         Archive.Root.Entries.Add(Folder)
         Archive.Root.Entries.Add(New LSPArchive.FileLSPEntry(Archive, True, False, False, True, Nothing, "Copy.bin", New Payload()))
-        Dim MetaPath As String = Path.GetTempFileName()
         File.WriteAllBytes(MetaPath, {4, 5})
         Archive.Root.Entries.Add(New LSPArchive.FileLSPEntry(Archive, False, False, False, False, Dated, "Meta.ini", New StreamableFile(MetaPath)))
         Return Archive
@@ -41,7 +48,7 @@ Public Class LSPArchiveTests
 
     <Fact> Public Sub ArchiveSavesAndLoadsBack()
         Dim Saved As New MemoryStream()
-        Using Archive As LSPArchive = Build()
+        Using Archive As LSPArchive = Build(MetaPath)
             Archive.Save(Saved)
             Assert.Equal(Archive.GetSize(0), Saved.Length)
         End Using
@@ -69,7 +76,7 @@ Public Class LSPArchiveTests
 
     <Fact> Public Sub SplitSaveMatchesSaveAndLoadsFromTwoStreams()
         Dim Whole As New MemoryStream(), Parts As New MemoryStream(), Output As New MemoryStream()
-        Using Archive As LSPArchive = Build()
+        Using Archive As LSPArchive = Build(MetaPath)
             Archive.Save(Whole)
             Archive.SetDataPositions(0)
             Archive.SaveDirectory(Parts)

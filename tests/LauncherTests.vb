@@ -189,15 +189,7 @@ Public Class LauncherTests
         Assert.Equal({16, 32, 48}, LoadMod("B", "[Miscellaneous]").Icons.Keys)
         WritePNG("C/Icons/24.png", 32)
         Assert.Equal("'Icons/24.png' must have a width of 24 and a height of 24.", Assert.Throws(Of Exception)(Function() LoadMod("C", "[Miscellaneous]")).Message)
-        ' A root file that a required hack's files claim needs that hack.
-        Assert.Equal("'CustomTerraFiles.ini' exists but 'CustomTerraFiles' is not specified as a required hack.", Assert.Throws(Of Exception)(Function() LoadWithCondition()).Message)
     End Sub
-
-    Private Function LoadWithCondition() As Launcher.Mod
-        Launcher.LoadedHacks("CustomTerraFiles").ModFileConditions.Add(New Launcher.ModFileCondition("CustomTerraFiles", "CustomTerraFiles.ini", True, False))
-        WriteFile("D/CustomTerraFiles.ini", "")
-        Return LoadMod("D", "[Miscellaneous]")
-    End Function
 
     <Fact>
     Public Sub FindsConflicts()

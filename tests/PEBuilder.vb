@@ -4,9 +4,7 @@
 ''' Resources: type → (resource name → data); a name starting with "#" is a numeric ID ("#10").
 ''' </summary>
 Public Class PEBuilder
-    Public Machine As UShort = &H14C
     Public Characteristics As UShort = &H102
-    Public Subsystem As UShort = 2
     Public SubsystemVersion As New Version(4, 0)
     Public Sections As New List(Of Tuple(Of String, UInteger, Byte())) ' name, RVA, raw data
     Public Resources As Dictionary(Of String, Dictionary(Of String, Byte()))
@@ -21,11 +19,11 @@ Public Class PEBuilder
         If Resources IsNot Nothing Then All.Add(Tuple.Create(".rsrc", ResourceRVA, BuildResources(Resources, ResourceRVA)))
         Dim MS As New MemoryStream(), W As New BinaryWriter(MS)
         W.Write(&H5A4DUS) : MS.Position = &H3C : W.Write(&H40)
-        W.Write(&H4550) : W.Write(Machine) : W.Write(CUShort(All.Count)) : W.Write(New Byte(11) {}) : W.Write(CUShort(224)) : W.Write(Characteristics)
+        W.Write(&H4550) : W.Write(&H14CUS) : W.Write(CUShort(All.Count)) : W.Write(New Byte(11) {}) : W.Write(CUShort(224)) : W.Write(Characteristics)
         Dim OptionalStart As Long = MS.Position
         W.Write(&H10BUS) : MS.Position = OptionalStart + 28 : W.Write(&H400000) : W.Write(&H1000) : W.Write(&H200)
         MS.Position = OptionalStart + 48 : W.Write(CUShort(SubsystemVersion.Major)) : W.Write(CUShort(SubsystemVersion.Minor))
-        MS.Position = OptionalStart + 68 : W.Write(Subsystem)
+        MS.Position = OptionalStart + 68 : W.Write(2US)
         MS.Position = OptionalStart + 92 : W.Write(16)
         If Resources IsNot Nothing Then MS.Position = OptionalStart + 96 + 16 : W.Write(ResourceRVA) : W.Write(All.Last().Item3.Length)
         Dim DataPos As Integer = CInt(OptionalStart) + 224 + 40 * All.Count
@@ -38,7 +36,7 @@ Public Class PEBuilder
         Return MS.ToArray()
     End Function
 
-    Public Shared Function BuildResources(ByVal Resources As Dictionary(Of String, Dictionary(Of String, Byte())), ByVal RVA As UInteger) As Byte()
+    Private Shared Function BuildResources(ByVal Resources As Dictionary(Of String, Dictionary(Of String, Byte())), ByVal RVA As UInteger) As Byte()
         Dim NameCount As Integer = Resources.Sum(Function(R) R.Value.Count)
         Dim TypeDir As Integer = 16 + 8 * Resources.Count
         Dim LangDir As Integer = TypeDir + 16 * Resources.Count + 8 * NameCount

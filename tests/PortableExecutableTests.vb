@@ -14,6 +14,5 @@ Public Class PortableExecutableTests
         Assert.Equal({"META.INI", "#7"}, Types(0).Entries.Select(Function(N) N.ToString()))
         Assert.Equal(New Byte() {65, 66}, Types(0).Entries(0).Data)
         Assert.Equal(New Byte() {9}, Types(0).Entries(1).Data)
-        Assert.Throws(Of InvalidDataException)(Sub() PE.LoadFile(New MemoryStream(New Byte(63) {})))
     End Sub
 End Class

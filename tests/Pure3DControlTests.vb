@@ -31,7 +31,7 @@ Public Class Pure3DControlTests
     ''' triangle mesh "tri", a skin (a strip, its shader missing) on skeleton "skel", a composite, a
     ''' scenegraph placing "tri" at y = 9, a world mesh, a locator and a loader locator.
     ''' </summary>
-    Friend Shared Function WriteFile() As Byte()
+    Private Shared Function WriteFile() As Byte()
         Dim Texture As New P3D.TextureChunk(Nothing) With {.Name = "tex", ._Identifier = Id.Texture}
         Texture.SetBitmap(New Bitmap(1, 1))
         Dim Shader As P3D.ShaderChunk = Make(New P3D.ShaderChunk(Nothing) With {.Name = "shd", .PddiShaderName = "simple"}, Id.Shader)

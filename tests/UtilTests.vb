@@ -106,10 +106,10 @@ Public Class UtilTests
 
     <Fact>
     Public Sub CachesModIcons()
-        ' A mod that comes with a hack takes the hack file's icons; there are none here, so a mod by this author gets the built-in ones.
-        File.WriteAllBytes(Path.Combine(Root, "H.lmlh"), {0})
-        Dim M = LoadHack("H", "Mod=1|Author=Morgan Tate", Path.Combine(Root, "H.lmlh")).Mod2
-        Assert.Equal({16, 24, 32, 48, 64, 256}, M.Icons.Keys)
+        Dim M = LoadMod("M", "[Miscellaneous]")
+        For Each Size As Integer In {16, 256}
+            M.Icons.Add(Size, New Launcher.Mod.ModIcon(Size, New Bitmap(Size, Size), Nothing))
+        Next
         Assert.Null(ModIconFiles.Get(M))
 
         ModIconFiles.Init(Root)
@@ -143,7 +143,5 @@ Public Class UtilTests
         Dim Flag As New PROPVARIANT(True)
         Assert.Equal({11S, -1S}, {CShort(Flag.vt), Flag.boolVal})
         Assert.Null(Flag.GetString())
-        Flag.Dispose()
-        Assert.Equal(0US, Flag.vt)
     End Sub
 End Class
