@@ -35,14 +35,14 @@ Public Class UtilTests
     End Function
 
     ''' <summary>
-    ''' Loads a hack from the Meta.ini in the folder Name; HackPath is the hack's file.
+    ''' Loads a hack from the Meta.ini in the folder Name.
     ''' </summary>
-    Private Function LoadHack(ByVal Name As String, ByVal Meta As String, ByVal HackPath As String) As Launcher.Hack
+    Private Function LoadHack(ByVal Name As String, ByVal Meta As String) As Launcher.Hack
         WriteMeta(Name, "[Miscellaneous]|RequiredLauncher=1.25.2|" & Meta)
         Dim Errors As New List(Of Launcher.ResourceLoadError)
         Using FileSystem As New DalnoZo.FileSystem
             FileSystem.MountPhysicalDirectory("", True, FileAttributes.Directory, False, Path.Combine(Root, Name), False)
-            Launcher.LoadHack(Name, HackPath, Errors, Launcher.OldMode.Error, FileSystem, Nothing, "Meta.ini", False, Nothing)
+            Launcher.LoadHack(Name, Path.Combine(Root, Name), Errors, Launcher.OldMode.Error, FileSystem, Nothing, "Meta.ini", False, Nothing)
         End Using
         Assert.Empty(Errors)
         Return Launcher.LoadedHacks(Name)
@@ -51,7 +51,7 @@ Public Class UtilTests
 
     <Fact>
     Public Sub GetsInformation()
-        Dim H = LoadHack("H", "Title=Hack H|InternalName=H|ResourceRequire=1|Author=Dee|Description=Fixes {things}", Path.Combine(Root, "H"))
+        Dim H = LoadHack("H", "Title=Hack H|InternalName=H|ResourceRequire=1|Author=Dee|Description=Fixes {things}")
         LoadMod("Z", "[Miscellaneous]|Title=Mod Z|InternalName=Shared")
         LoadMod("W", "[Miscellaneous]|Title=Mod W|InternalName=Shared")
         Dim A = LoadMod("A", "[Miscellaneous]|Title=Mod A|Description=One|Author=Ann|Category=Cars|RequiredHack=H|RequiredMod=Shared|RequiredMod=Missing|" &
