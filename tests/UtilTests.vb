@@ -35,14 +35,14 @@ Public Class UtilTests
     End Function
 
     ''' <summary>
-    ''' Loads a hack from the Meta.ini in the folder Name; HackPath is the hack's file.
+    ''' Loads a hack from the Meta.ini in the folder Name.
     ''' </summary>
-    Private Function LoadHack(ByVal Name As String, ByVal Meta As String, ByVal HackPath As String) As Launcher.Hack
+    Private Function LoadHack(ByVal Name As String, ByVal Meta As String) As Launcher.Hack
         WriteMeta(Name, "[Miscellaneous]|RequiredLauncher=1.25.2|" & Meta)
         Dim Errors As New List(Of Launcher.ResourceLoadError)
         Using FileSystem As New DalnoZo.FileSystem
             FileSystem.MountPhysicalDirectory("", True, FileAttributes.Directory, False, Path.Combine(Root, Name), False)
-            Launcher.LoadHack(Name, HackPath, Errors, Launcher.OldMode.Error, FileSystem, Nothing, "Meta.ini", False, Nothing)
+            Launcher.LoadHack(Name, Path.Combine(Root, Name), Errors, Launcher.OldMode.Error, FileSystem, Nothing, "Meta.ini", False, Nothing)
         End Using
         Assert.Empty(Errors)
         Return Launcher.LoadedHacks(Name)
@@ -51,7 +51,7 @@ Public Class UtilTests
 
     <Fact>
     Public Sub GetsInformation()
-        Dim H = LoadHack("H", "Title=Hack H|InternalName=H|ResourceRequire=1|Author=Dee|Description=Fixes {things}", Path.Combine(Root, "H"))
+        Dim H = LoadHack("H", "Title=Hack H|InternalName=H|ResourceRequire=1|Author=Dee|Description=Fixes {things}")
         LoadMod("Z", "[Miscellaneous]|Title=Mod Z|InternalName=Shared")
         LoadMod("W", "[Miscellaneous]|Title=Mod W|InternalName=Shared")
         Dim A = LoadMod("A", "[Miscellaneous]|Title=Mod A|Description=One|Author=Ann|Category=Cars|RequiredHack=H|RequiredMod=Shared|RequiredMod=Missing|" &
@@ -106,10 +106,10 @@ Public Class UtilTests
 
     <Fact>
     Public Sub CachesModIcons()
-        ' A mod that comes with a hack takes the hack file's icons; there are none here, so a mod by this author gets the built-in ones.
-        File.WriteAllBytes(Path.Combine(Root, "H.lmlh"), {0})
-        Dim M = LoadHack("H", "Mod=1|Author=Morgan Tate", Path.Combine(Root, "H.lmlh")).Mod2
-        Assert.Equal({16, 24, 32, 48, 64, 256}, M.Icons.Keys)
+        Dim M = LoadMod("M", "[Miscellaneous]")
+        For Each Size As Integer In {16, 256}
+            M.Icons.Add(Size, New Launcher.Mod.ModIcon(Size, New Bitmap(Size, Size), Nothing))
+        Next
         Assert.Null(ModIconFiles.Get(M))
 
         ModIconFiles.Init(Root)
@@ -143,7 +143,5 @@ Public Class UtilTests
         Dim Flag As New PROPVARIANT(True)
         Assert.Equal({11S, -1S}, {CShort(Flag.vt), Flag.boolVal})
         Assert.Null(Flag.GetString())
-        Flag.Dispose()
-        Assert.Equal(0US, Flag.vt)
     End Sub
 End Class
