@@ -131,6 +131,15 @@ Public Class P3DTests
         Sprite.SetBitmap(Solid(Color.Blue))
         Assert.Equal(1UI, Sprite.ImageCount)
         Assert.Equal(Color.Blue.ToArgb(), Sprite.GetBitmap().GetPixel(1, 1).ToArgb())
+
+        ' Two 2x2 images tile a 4x2 sprite left to right; each keeps its place.
+        Sprite.Children.Clear()
+        Sprite.Children.Add(New P3D.ImageChunk(Sprite, Solid(Color.Red), "a"))
+        Sprite.Children.Add(New P3D.ImageChunk(Sprite, Solid(Color.Blue), "b"))
+        Sprite.ImageWidth = 4
+        Dim Tiled As Bitmap = Sprite.GetBitmap()
+        Assert.Equal(Color.Red.ToArgb(), Tiled.GetPixel(0, 1).ToArgb())
+        Assert.Equal(Color.Blue.ToArgb(), Tiled.GetPixel(3, 0).ToArgb())
     End Sub
 
     <Fact> Public Sub ParametersAndStringsSurviveAWriteAndReload()

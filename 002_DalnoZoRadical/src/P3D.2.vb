@@ -821,6 +821,8 @@ Namespace DalnoZo.Radical
                         If Me.Children(i).GetType() Is GetType(P3D.ImageChunk) Then
                             Dim imgBitmap As Bitmap = CType(Me.Children(i), P3D.ImageChunk).GetBitmap()
                             If imgBitmap IsNot Nothing Then
+                                ' The clip keeps the copy to the tile: libgdiplus clears the rest of the surface.
+                                Graphics.SetClip(New Rectangle(XOffset, YOffset, imgBitmap.Width, imgBitmap.Height))
                                 Graphics.DrawImage(imgBitmap, New Rectangle(XOffset, YOffset, imgBitmap.Width, imgBitmap.Height))
                                 ' Adjacent tiles overlap by twice BlitBorder. With ImageWidth 256,
                                 ' tiles 130 wide and BlitBorder 1, the second tile is drawn at X
