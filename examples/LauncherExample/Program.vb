@@ -20,6 +20,8 @@ Module Program
             Launcher.GetModTextSettingCallback = Function(S) Nothing
             Launcher.GetModColourSettingCallback = Function(S) Nothing
 
+            Dim CompileName As String = If(Args.Length > 3 AndAlso Args(2) = "-compile", Args(3), Nothing)
+            Dim Result As Integer = 0
             Dim Errors As New List(Of Launcher.ResourceLoadError)
             Launcher.LoadHacks(Args(0), Errors, Function(Name) True, Nothing, Launcher.OldMode.Error, Nothing)
 
@@ -28,10 +30,18 @@ Module Program
                 Dim Compiled As Boolean = File.Exists(ModPath)
                 Try
                     Dim NewMod As New Launcher.Mod(Launcher, Name, ModPath, Nothing, Compiled)
-                    If Not Compiled AndAlso Args.Length > 3 AndAlso Args(2) = "-compile" AndAlso String.Equals(Args(3), Name, StringComparison.OrdinalIgnoreCase) Then
+                    If Not Compiled AndAlso String.Equals(CompileName, Name, StringComparison.OrdinalIgnoreCase) Then
+                        CompileName = Nothing
                         NewMod.Load(False, False, Launcher.ScanFilesMode.All)
-                        Dim Section = NewMod.CompileSections(0)
-                        If NewMod.Compile(Section, Function(File, Title) True, Function() True) Then Console.WriteLine("Compiled {0} to {1}", Name, Path.GetFullPath(Path.Combine(ModPath, Section.OutputPath)))
+                        Dim HasOutputPath As Boolean
+                        Dim Compilable As Boolean = Util.IsModCompilable(NewMod, HasOutputPath)
+                        If Compilable AndAlso HasOutputPath Then
+                            Dim Section = NewMod.OnlyCompileSection
+                            If NewMod.Compile(Section, Function(File, Title) True, Function() True) Then Console.WriteLine("Compiled {0} to {1}", Name, Path.GetFullPath(Path.Combine(ModPath, Section.OutputPath)))
+                        Else
+                            Console.WriteLine("{0} cannot be compiled: {1}.", Name, If(Compilable, "it has no OutputPath", "it belongs to a hack"))
+                            Result = 1
+                        End If
                         NewMod = New Launcher.Mod(Launcher, Name, ModPath, Nothing, False)
                     End If
                     If NewMod.Load(False, False, Launcher.ScanFilesMode.All) AndAlso Not Launcher.LoadedMods.ContainsKey(NewMod.Name) Then Launcher.LoadedMods.Add(NewMod.Name, NewMod)
@@ -40,6 +50,10 @@ Module Program
                 End Try
             Next
 
+            If CompileName IsNot Nothing Then
+                Console.WriteLine("No mod folder named {0}.", CompileName)
+                Result = 1
+            End If
             For Each LoadError In Errors
                 Console.WriteLine("Error: {0} ({1})", LoadError.Error, LoadError.Path)
             Next
@@ -58,7 +72,7 @@ Module Program
             Next
 
             Console.WriteLine("Settings: " & Launcher.GetModSettings(Enabled, Nothing))
+            Return Result
         End Using
-        Return 0
     End Function
 End Module

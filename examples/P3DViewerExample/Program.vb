@@ -3,7 +3,20 @@
 ''' of the file is placed at the origin and seen through one perspective camera 5 units back.
 ''' </summary>
 Module Program
-    Sub Main(ByVal Args As String())
+    Function Main(ByVal Args As String()) As Integer
+        If Args.Length < 1 Then
+            Console.WriteLine("Usage: P3DViewerExample.exe File.p3d")
+            Return 1
+        End If
+        Dim Root As P3D.Chunk
+        Try
+            Using Stream As New IO.FileStream(Args(0), IO.FileMode.Open, IO.FileAccess.Read)
+                Root = P3D.LoadFile(Stream)
+            End Using
+        Catch ex As Exception
+            Console.WriteLine(ex.Message)
+            Return 1
+        End Try
         Dim Form As New Form() With {.Text = Args(0), .Width = 640, .Height = 480}
         Dim View As New Pure3DControl() With {.Dock = DockStyle.Fill}
         Form.Controls.Add(View)
@@ -11,10 +24,7 @@ Module Program
         ' The device exists once the control's handle does, so the file is loaded when the form shows.
         AddHandler Form.Shown,
             Sub()
-                Dim File As Pure3DControl.LoadedFile
-                Using Stream As New IO.FileStream(Args(0), IO.FileMode.Open, IO.FileAccess.Read)
-                    File = View.LoadFile(P3D.LoadFile(Stream), Nothing, Args(0))
-                End Using
+                Dim File As Pure3DControl.LoadedFile = View.LoadFile(Root, Nothing, Args(0))
                 Dim World As New Pure3DControl.World(View, False)
                 For Each Renderable As Pure3DControl.IRenderable In File.LoadedDrawables.Cast(Of Pure3DControl.IRenderable).Concat(File.LoadedWorld)
                     World.Entities.Add(New Pure3DControl.Entity(View, Matrix.Identity, 0, 0, Renderable, True, File))
@@ -29,5 +39,6 @@ Module Program
                 View.Invalidate()
             End Sub
         Application.Run(Form)
-    End Sub
+        Return 0
+    End Function
 End Module
