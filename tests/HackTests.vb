@@ -186,8 +186,41 @@ Public Class HackTests
         Assert.True(HackMod.Combined AndAlso HackMod.IsMod AndAlso HackMod.SupportsDemo)
         Assert.Equal({"Music", "2.0", Pack}, {HackMod.Title, HackMod.Version, HackMod.Path})
         Assert.Equal(New FileInfo(Pack).Length, HackMod.Size)
-        ' Its files are the hack's folder; the Windows shell finds no icon in the file.
+        ' Its files are the hack's folder; the file has no icon group, so it has no icons.
         Assert.Equal({"English"}, DirectCast(HackMod.Settings("Language"), Launcher.Mod.LanguageSetting).Options)
         Assert.Empty(HackMod.Icons)
     End Sub
+
+    <Fact>
+    Public Sub TakesTheIconsOfAHackModFromItsFile()
+        ' An icon group (RT_GROUP_ICON 14) of a red 16 and a blue 32 image (RT_ICON 3, IDs 1 and 2).
+        Dim Images As New Dictionary(Of String, Byte()) From {{"#1", IconImage(16, Color.Red)}, {"#2", IconImage(32, Color.Blue)}}
+        Dim Group As New MemoryStream(), W As New BinaryWriter(Group)
+        W.Write(0US) : W.Write(1US) : W.Write(2US)
+        For Each Image In Images
+            W.Write(New Byte() {Image.Value(4), Image.Value(4), 0, 0}) : W.Write(1US) : W.Write(32US) : W.Write(Image.Value.Length) : W.Write(UShort.Parse(Image.Key.Substring(1)))
+        Next
+        Dim Builder As New PEBuilder With {.Resources = New Dictionary(Of String, Dictionary(Of String, Byte())) From {
+            {"DATA", New Dictionary(Of String, Byte()) From {{"Meta.ini", Text.Encoding.ASCII.GetBytes("[Miscellaneous]" & vbLf & "RequiredLauncher=1.25.2" & vbLf & "Mod=1")}}},
+            {"#3", Images}, {"#14", New Dictionary(Of String, Byte()) From {{"#1", Group.ToArray()}}}}}
+        WriteFile("hacks/Icons.lmlh", Builder.Build())
+        Assert.Empty(LoadHacks("hacks"))
+        Dim Icons = Launcher.LoadedHacks("Icons").Mod2.Icons
+        Assert.Equal({16, 32}, Icons.Keys.OrderBy(Function(K) K))
+        Assert.Equal({16, Color.Red.ToArgb()}, {Icons(16).Image.Width, DirectCast(Icons(16).Image, Bitmap).GetPixel(8, 8).ToArgb()})
+        Assert.Equal({32, Color.Blue.ToArgb()}, {Icons(32).Image.Width, DirectCast(Icons(32).Image, Bitmap).GetPixel(16, 16).ToArgb()})
+    End Sub
+
+    ''' <summary>
+    ''' An RT_ICON image of one colour: a 32-bit bitmap, its height doubled for the AND mask, which is clear.
+    ''' </summary>
+    Private Shared Function IconImage(ByVal Size As Integer, ByVal Colour As Color) As Byte()
+        Dim MS As New MemoryStream(), W As New BinaryWriter(MS)
+        W.Write(40) : W.Write(Size) : W.Write(Size * 2) : W.Write(1US) : W.Write(32US) : W.Write(New Byte(23) {})
+        For I As Integer = 1 To Size * Size
+            W.Write(Colour.ToArgb())
+        Next
+        W.Write(New Byte(Size * 4 - 1) {})
+        Return MS.ToArray()
+    End Function
 End Class
