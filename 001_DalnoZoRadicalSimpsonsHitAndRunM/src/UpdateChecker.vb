@@ -2,7 +2,7 @@ Imports System.IO
 Imports System.Text
 
 Public Class UpdateChecker
-    Public Const DefaultURL As String = "http://dalnozo.com/external/update.php"
+    Public Const DefaultURL As String = "https://dalnozo.com/external/update.php"
 
     Private ReadOnly UserAgent As String
     Private ReadOnly UpdateURL As String
