@@ -65,7 +65,7 @@ Public Class HackTests
     Public Sub LoadsSingleAndCombinedHackFiles()
         WriteHack("hacks/HackSupport.lmlh", "[Miscellaneous]|InternalName=HackSupport|RequiredLauncher=1.25.2|HackRequire=1")
         Dim Pack As String = WriteHack("hacks/more/Pack.lmlh", New Version(4, 0), "Meta.ini", "[Miscellaneous]|RequiredLauncher=1.25.2",
-                                       "Lights/Meta.ini", "[Miscellaneous]|InternalName=CustomHeadlights", "Text\Meta.ini", "[Miscellaneous]|RequiredLauncher=1.24")
+                                       "Lights/Meta.ini", "[Miscellaneous]|InternalName=CustomHeadlights|HackRequire=1|[LegacyResource]|InternalName=OldHeadlights", "Text\Meta.ini", "[Miscellaneous]|RequiredLauncher=1.24")
         WriteFile("hacks/notes.txt", {})
         Dim Names As New List(Of String), InnerNames As New List(Of String)
         Dim Errors As New List(Of Launcher.ResourceLoadError)
@@ -89,6 +89,10 @@ Public Class HackTests
         Assert.Empty(Launcher.LoadedHacks("HackSupport").RequiredHackNames)
         Lights.ResolveRequiredHacks()
         Assert.Equal({Launcher.LoadedHacks("HackSupport")}, Lights.RequiredHacks)
+        ' A hack with IgnoreLegacyModRequire drops a required name that only Lights' legacy resource has.
+        Launcher.LoadHack("Legacy", WriteHack("legacy/Legacy.lmlh", "[Miscellaneous]|RequiredLauncher=1.25.2|RequiredHack=OldHeadlights|IgnoreLegacyModRequire=1"), Errors, Nothing, Launcher.OldMode.Error, Nothing)
+        Launcher.LoadedHacks("Legacy").ResolveRequiredHacks()
+        Assert.Equal({Launcher.LoadedHacks("HackSupport")}, Launcher.LoadedHacks("Legacy").RequiredHacks)
 
         ' The callback stops the walk; without HackSupport loaded, resolving an inner hack's requirements throws.
         Using Other As New Launcher()

@@ -794,7 +794,7 @@ Partial Public Class Launcher
 #Region "MountSteps"
 
         Protected Overrides Function ShouldIgnoreLegacyModRequire() As Boolean
-            Return False
+            Return IgnoreLegacyModRequire
         End Function
 #End Region
 
