@@ -269,20 +269,20 @@ Partial Public Class Launcher
                             ' skipped silently. For example, "48.png" gives the 48 icon.
                             If FileSystem.Exists("Icons/" + Entry, True, False, False, False) AndAlso Entry.EndsWith(".png", True, CultureInfo.InvariantCulture) AndAlso Int32.TryParse(IO.Path.ChangeExtension(Entry, Nothing), NumberStyles.Integer, CultureInfo.InvariantCulture, Size) Then
                                 Dim ImageObject As Image
-                                Using iStream As IO.Stream = FileSystem.Open("Icons/" + Entry, True, False, False, False)
-                                    ImageObject = Image.FromStream(iStream)
+                                Using iStream As IO.Stream = FileSystem.Open("Icons/" + Entry, True, False, False, False), Source As Image = Image.FromStream(iStream)
+                                    ImageObject = New Bitmap(Source)
                                 End Using
                                 ' The image must be square and match the size in its file
                                 ' name.
-                                If ImageObject.Width <> Size OrElse ImageObject.Height <> Size Then Throw New Exception(LanguageLocalisation.ApplyFormat("'{0}' must have a width of {1} and a height of {2}.", "Icons/" + Entry, Size.ToString, Size.ToString))
+                                If ImageObject.Width <> Size OrElse ImageObject.Height <> Size Then ImageObject.Dispose() : Throw New Exception(LanguageLocalisation.ApplyFormat("'{0}' must have a width of {1} and a height of {2}.", "Icons/" + Entry, Size.ToString, Size.ToString))
                                 ' The source path is kept only for uncompiled mods.
                                 Icons.Add(Size, New ModIcon(Size, ImageObject, If(Compiled, Nothing, Path + "\Icons\" + Entry)))
                             End If
                         Next
                     ElseIf FileSystem.Exists("Icon.png", True, False, False, False) Then
                         Dim ImageObject As Image
-                        Using iStream As IO.Stream = FileSystem.Open("Icon.png", True, False, False, False)
-                            ImageObject = Image.FromStream(iStream)
+                        Using iStream As IO.Stream = FileSystem.Open("Icon.png", True, False, False, False), Source As Image = Image.FromStream(iStream)
+                            ImageObject = New Bitmap(Source)
                         End Using
                         If ImageObject.Width <> ImageObject.Height Then Throw New Exception(LanguageLocalisation.ApplyFormat("'{0}' must have the same width and height.", "Icon.png"))
                         ' A lone Icon.png is stored under its own width.
