@@ -502,7 +502,7 @@ Partial Public Class Launcher
                             DefaultValue = NewValue
                             ' Legacy options have no value list, so Default is an index into the
                             ' Option properties.
-                            If DefaultValue >= Options.Count Then
+                            If DefaultValue < 0 OrElse DefaultValue >= Options.Count Then
                                 Throw New Exception(LanguageLocalisation.ApplyFormat("'{0}' section with '{1}' property value '{2}' has '{3}' property value higher than or equal to amount of '{4}' properties.", "Setting", "Type", Setting.Types.MultipleChoice.ToString(), "Default", "Option"))
                             End If
                         Else
