@@ -29,6 +29,15 @@ Public Class ControlTests
             Assert.False(Preview.Playing)
             Assert.Equal("Play", Button.Text)
             Assert.Equal(0.0F, CType(Preview.Controls.Find("Bar1", True)(0), LegacyBar).Value)
+            ' Looping a 100 ms sound for longer than that, then unchecking Loop, still lets Play resume.
+            Dim LoopBox As CheckBox = Preview.Controls.Find("CheckBox2", True)(0)
+            Preview.Sound = New LegacyPCMWAVAudio(1, 2, 8000, 16, New Byte(3199) {})
+            LoopBox.Checked = True
+            Preview.StartSound()
+            Threading.Thread.Sleep(250)
+            LoopBox.Checked = False
+            Preview.StartSound()
+            Assert.True(Preview.Playing)
             Preview.Sound = Nothing
             Assert.True(Meter.Disabled)
             Assert.False(Preview.Playing)

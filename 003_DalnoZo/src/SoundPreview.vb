@@ -84,8 +84,8 @@ Public Class SoundPreview
             Bar1.Value = 0
             StartPosition = 0
         Else 'Otherwise, update the new start position
-            ' Pausing adds the elapsed time to StartPosition so the next StartSound resumes there.
-            If Playing Then StartPosition += Environment.TickCount - StartTicks
+            ' Pausing adds the elapsed time, wrapped as a loop may run past the end, so StartSound resumes there.
+            If Playing Then StartPosition = (StartPosition + Environment.TickCount - StartTicks) Mod _Sound.Duration
         End If
 
         If Not Stopped Then My.Computer.Audio.Stop()
