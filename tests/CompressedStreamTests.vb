@@ -26,5 +26,8 @@ Public Class CompressedStreamTests
         ' A block larger than what is left of the stated size is refused.
         Dim Truncated As New Radical.CompressedStream(New MemoryStream(Compressed()), 40, True, True)
         Assert.Throws(Of InvalidDataException)(Function() Truncated.Read(All, 0, 1))
+        ' An uncompressed block cut short is not made up with zeros.
+        Dim Cut As New Radical.CompressedStream(New MemoryStream(Compressed().Take(Compressed().Length - 1).ToArray()), 49, True, True)
+        Assert.Throws(Of EndOfStreamException)(Function() Cut.Read(All, 0, 49))
     End Sub
 End Class

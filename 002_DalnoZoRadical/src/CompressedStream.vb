@@ -200,7 +200,7 @@ Public Class CompressedStream
             End If
             Dim DecompressedBlock(0 To DecompressedBlockSize - 1) As Byte
             If SupportUncompressedBlocks AndAlso CompressedSize = 0 Then
-                Stream.Read(DecompressedBlock, 0, DecompressedBlockSize)
+                DecompressedBlock = Reader.ReadBytes(DecompressedBlockSize)
             Else
                 If Stream.CanSeek AndAlso CompressedSize > Stream.Length - Stream.Position Then
                     Throw New IO.InvalidDataException("Invalid compressed block size.")
