@@ -21,11 +21,14 @@ Public Class RSDAudioTests
         Assert.Equal(New Byte() {32, 33, 34, 35}, VAG.ConvertToADPCMAudio().Data)
 
         Dim Block(19) As Byte
-        Block(2) = 100 : Block(4) = &H74 : Block(5) = &HC
+        Block(2) = 100 : Block(4) = &H74 : Block(5) = &HC : Block(19) = &H77
         Dim RADP = DirectCast(Load(Bytes(New Radical.RADPRSDAudio(1, 4, 22050, Block))), Radical.RADPRSDAudio)
         Dim WAV As LegacyPCMWAVAudio = RADP.ConvertToPCMWAVAudio()
         Assert.Equal(64, WAV.Data.Length)
         Assert.Equal(New Short() {107, 123, 102, 104}, Enumerable.Range(0, 4).Select(Function(I) BitConverter.ToInt16(WAV.Data, I * 2)))
+        ' The quiet run of zero codes leaves the index at 0 (step 7, sample 119), so the last two
+        ' codes 7 add 7 + 3 + 1 and then, at index 8 (step 16), 2 + 16 + 8 + 4.
+        Assert.Equal(New Short() {119, 130, 160}, Enumerable.Range(29, 3).Select(Function(I) BitConverter.ToInt16(WAV.Data, I * 2)))
         Block(0) = 89
         Assert.Null(New Radical.RADPRSDAudio(1, 4, 22050, Block).ConvertToPCMWAVAudio())
     End Sub

@@ -57,7 +57,7 @@ Public MustInherit Class RSDAudio : Inherits LegacyAudio
 
     Shared Function FromStream(ByVal Stream As IO.Stream, ByVal Length As Long) As RSDAudio
         If Stream.Length - Stream.Position < Length Then Return Nothing
-        If Length < &H8 Then Return Nothing
+        If Length < &H800 Then Return Nothing
         Dim Reader As New IO.BinaryReader(Stream)
 
         Dim Type As String = System.Text.Encoding.ASCII.GetString(Reader.ReadBytes(&H8))
@@ -199,12 +199,11 @@ Public Class RADPRSDAudio : Inherits RSDAudio
                     Else
                         PredictedSample += VP
                     End If
-                    Index += IndexTable(Value)
-                    ' Index itself is never clamped and keeps accumulating; only the table lookup
-                    ' is bounded to 0..88.
+                    ' As in standard IMA ADPCM, Index is clamped to 0..88 after each code.
+                    Index = Util.Clamp(Index + IndexTable(Value), 0, 88)
                     [Step] = StepTable(Util.Clamp(Index, 0, 88))
-                    ' Only the written sample is clamped. The running predictor keeps its
-                    ' unclamped value for the next code.
+                    ' The running predictor is clamped to the 16-bit range, as in standard IMA ADPCM.
+                    PredictedSample = Util.Clamp(PredictedSample, -32768, 32767)
                     Writer.Write(CShort(Util.Clamp(PredictedSample, -32768, 32767)))
                 Next
             Next
