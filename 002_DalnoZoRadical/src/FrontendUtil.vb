@@ -518,10 +518,9 @@ Public Class FrontendUtil
                 ' in place when Add runs with Create.
                 FrontendPageChunk.Add(FrontendProjectChunk, FrontendPageIndex, ChangeReasons.Create)
 
-                ' The first page goes in at index 0 and every later one at index 1. After the
-                ' first page the index stays 1 for the rest of this call and for later calls that
-                ' share it.
-                If FrontendPageIndex < 1 Then
+                ' Each new page goes in after the one before it, so pages keep the file's order,
+                ' also across later calls that share the index (-1, at the end, stays -1).
+                If FrontendPageIndex >= 0 Then
                     FrontendPageIndex += 1
                 End If
             End If

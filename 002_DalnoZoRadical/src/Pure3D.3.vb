@@ -217,7 +217,7 @@ Partial Public NotInheritable Class Pure3D
         Public Normals() As Byte
 
         Sub New(ByVal File As File, ByVal Normals() As Byte)
-            MyBase.New(File, Types.NormalList)
+            MyBase.New(File, Types.PackedNormalList)
             Me.Normals = Normals
         End Sub
 
