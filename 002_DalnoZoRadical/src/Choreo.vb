@@ -170,11 +170,11 @@ Public Class Choreo
         Return True
     End Function
     Public Shared Function IsNextWritableElementBlank(ByVal Element As Element, ByVal Elements As List(Of Element)) As Boolean
-        ' Only the element directly after is looked at, whether or not it will be written; past
-        ' the end counts as blank.
+        ' Only the element directly after is looked at; one that will not be written is not a
+        ' blank line, so it does not take the indentation away. Past the end counts as blank.
         Dim Index As Integer = Elements.IndexOf(Element) + 1
         If Index >= Elements.Count Then Return True
-        Return Elements(Index).IsBlank()
+        Return Elements(Index).ShouldBeWritten() AndAlso Elements(Index).IsBlank()
     End Function
 #End Region
 #Region "Load"

@@ -269,9 +269,12 @@ Public Class SavedGame
 
     Public Sub Load(ByVal FilePath As String)
         Dim Stream As New FileStream(FilePath, FileMode.Open, FileAccess.Read, FileShare.Read)
-        Load(Stream)
-        Stream.Close()
-        Stream.Dispose()
+        Try
+            Load(Stream)
+        Finally
+            Stream.Close()
+            Stream.Dispose()
+        End Try
     End Sub
 
     Public Sub Load(ByVal Stream As Stream)
@@ -323,9 +326,12 @@ Public Class SavedGame
 
     Public Sub Save(ByVal FilePath As String)
         Dim Stream As New FileStream(FilePath, FileMode.Create, FileAccess.Write, FileShare.None)
-        Save(Stream)
-        Stream.Close()
-        Stream.Dispose()
+        Try
+            Save(Stream)
+        Finally
+            Stream.Close()
+            Stream.Dispose()
+        End Try
     End Sub
 
     Public Sub Save(ByVal Stream As Stream)
