@@ -108,6 +108,10 @@ Public Class P3DTests
         Assert.Equal(Color.Red.ToArgb(), Image.GetBitmap().GetPixel(1, 1).ToArgb())
         Image.SetBitmap(Solid(Color.Blue))
         Assert.Equal(Color.Blue.ToArgb(), Image.GetBitmap().GetPixel(0, 0).ToArgb())
+        Dim Indexed As New Bitmap(2, 2, Imaging.PixelFormat.Format8bppIndexed)
+        Assert.Equal(1UI, New P3D.ImageChunk(Nothing, Indexed, "p").Palettized)
+        Image.SetBitmap(Indexed)
+        Assert.Equal(1UI, Image.Palettized)
 
         ' One DXT1 block: colour 0 red, colour 1 blue; pixel (1, 0) takes colour 1.
         Dim DDS As New MemoryStream()
@@ -125,12 +129,16 @@ Public Class P3DTests
         Texture.SetBitmap(Solid(Color.Lime))
         Assert.Equal(Color.Lime.ToArgb(), Texture.GetBitmap().GetPixel(1, 0).ToArgb())
         Assert.Equal(2UI, Texture.Width)
+        Dim Made As New P3D.TextureChunk(Nothing, Solid(Color.Lime)) With {.Name = "made"}
+        Assert.Equal(Color.Lime.ToArgb(), CType(Made.Clone(), P3D.TextureChunk).GetBitmap().GetPixel(0, 1).ToArgb())
 
         Dim Sprite As New P3D.SpriteChunk(Nothing) With {.Name = "spr"}
         Sprite.SetBitmap(Solid(Color.Red))
         Sprite.SetBitmap(Solid(Color.Blue))
         Assert.Equal(1UI, Sprite.ImageCount)
         Assert.Equal(Color.Blue.ToArgb(), Sprite.GetBitmap().GetPixel(1, 1).ToArgb())
+        Dim MadeSprite As New P3D.SpriteChunk(Nothing, Solid(Color.Red)) With {.Name = "made", .Shader = "shd"}
+        Assert.Equal(Color.Red.ToArgb(), CType(MadeSprite.Clone(), P3D.SpriteChunk).GetBitmap().GetPixel(1, 0).ToArgb())
 
         ' Two 2x2 images tile a 4x2 sprite left to right; each keeps its place.
         Sprite.Children.Clear()
@@ -166,6 +174,10 @@ Public Class P3DTests
         Assert.Equal("Yo", Language.LookupString("B"))
         Assert.Equal("Hi", Language.LookupString("A"))
         Assert.Null(Language.LookupString("C"))
+
+        Dim History As New P3D.HistoryChunk(Nothing) With {.History = {New String("h"c, 130), "end"}, ._Identifier = P3D.Chunk.Identifier.History}
+        Assert.Equal(History.History, CType(History.Clone(), P3D.HistoryChunk).History)
+        Assert.IsType(Of P3D.WeightListChunk)(New P3D.WeightListChunk(Nothing, {New Vector3(1, 0, 0)}).Clone())
     End Sub
 
     <Fact> Public Sub MeshesAndCollisionConvertToAndFromOBJ()

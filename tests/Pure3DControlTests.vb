@@ -94,7 +94,13 @@ Public Class Pure3DControlTests
             Second = View.LoadFile(P3D.LoadFile(New MemoryStream(WriteFile())), Nothing, "b.p3d")
             Assert.Same(Second.LoadedShaders(0), View.GetLoadedShader("shd"))
             Assert.Same(First.LoadedDrawables(0), View.GetLoadedDrawable("tri"))
-            View.UnloadFile(First)
+            ' An unload on another thread waits while the list is locked.
+            Dim Unload As Threading.Tasks.Task
+            SyncLock View.LoadedFiles
+                Unload = Threading.Tasks.Task.Run(Sub() View.UnloadFile(First))
+                Assert.False(Unload.Wait(200))
+            End SyncLock
+            Unload.Wait()
             Assert.Equal({First}, Unloaded)
             Assert.Empty(First.LoadedDrawables)
             Assert.Same(Second.LoadedDrawables(0), View.GetLoadedDrawable("tri"))
@@ -122,6 +128,10 @@ Public Class Pure3DControlTests
             Dim Drawn As DrawCall = View.D3DDevice.DrawCalls.Single()
             Assert.Equal(PrimitiveType.TriangleList, Drawn.PrimitiveType)
             Assert.Equal(1, Drawn.PrimitiveCount)
+
+            ' A composite whose skeleton is not in its own file keeps its prop at identity.
+            Dim Lone As Pure3DControl.LoadedCompositeDrawable = View.LoadFile(Make(New P3D.Pure3DFileChunk(Nothing), Id.Pure3DFile, Composite("lone", "tri", Nothing)), Nothing, "b.p3d").LoadedDrawables.Single()
+            Assert.Equal(View.GetLoadedDrawable("tri").GetCentre(), Lone.Drawables.Single().GetCentre())
         End Using
     End Sub
 

@@ -119,7 +119,8 @@ Partial Public Class Pure3DControl
             ' object subs
             Public Overrides Function GetMatrix() As Matrix
                 ' The joint matrix is read on every call. Pose changes therefore show on the next
-                ' draw, once SetAbsoluteMatrices has run.
+                ' draw, once SetAbsoluteMatrices has run. Without a skeleton the prop stays at identity.
+                If CompositeDrawable.Skeleton Is Nothing Then Return MyBase.GetMatrix()
                 Return CompositeDrawable.Skeleton.Joints(SkeletonJoint).AbsoluteMatrix
             End Function
 

@@ -455,7 +455,8 @@ Namespace DalnoZo.Radical
                     MS.Close()
                     Return GetBitmap
                 Else
-                    GetBitmap = Image.FromStream(MS)
+                    ' The image reads its stream as long as it lives, so it gets one of its own.
+                    GetBitmap = Image.FromStream(New MemoryStream(Me.ImageData))
                     MS.Close()
                     Return GetBitmap
                 End If
@@ -542,9 +543,9 @@ Namespace DalnoZo.Radical
                 Dim Index As Integer = 0
 
                 While Index < Me.Children.Count
-                    ' This matches the exact type only, so image data that fell back to DataChunk
-                    ' on load is kept.
-                    If Me.Children(Index).GetType() Is GetType(P3D.ImageDataChunk) Then
+                    ' This matches the identifier, so image data that fell back to DataChunk on
+                    ' load goes too.
+                    If Me.Children(Index)._Identifier = Identifier.ImageData Then
                         Me.Children.Remove(Me.Children(Index))
                     Else
                         Index += 1
@@ -561,7 +562,7 @@ Namespace DalnoZo.Radical
                 Me.Format = 1
                 Me.HasAlpha = If(Bitmap.PixelFormat.HasAlpha(), 1, 0)
                 Me.Height = Bitmap.Height
-                Me.Palettized = CUInt(Bitmap.PixelFormat.IsPalettised())
+                Me.Palettized = If(Bitmap.PixelFormat.IsPalettised(), 1, 0)
                 Me.Version = 14000
                 ' The header fields are taken from the new bitmap, and Version is reset to 14000
                 ' on every replacement.
@@ -584,7 +585,7 @@ Namespace DalnoZo.Radical
                 Me.Format = 1
                 Me.HasAlpha = If(Bitmap.PixelFormat.HasAlpha(), 1, 0)
                 Me.Height = Bitmap.Height
-                Me.Palettized = CUInt(Bitmap.PixelFormat.IsPalettised())
+                Me.Palettized = If(Bitmap.PixelFormat.IsPalettised(), 1, 0)
                 Me.Version = 14000
                 Me.Width = Bitmap.Width
                 MyBase._Identifier = Identifier.Image
@@ -704,7 +705,8 @@ Namespace DalnoZo.Radical
             Public Sub New(ByVal ParentChunk As Chunk, ByVal Bitmap As Bitmap)
                 MyBase.New(ParentChunk)
                 Me._Identifier = Identifier.Texture
-                Me.Children.Add(New ImageChunk(Me, Bitmap, Me.Name))
+                ' Name is not set yet here, so the image is named "" to be writable.
+                Me.Children.Add(New ImageChunk(Me, Bitmap, ""))
                 Me.Bpp = Bitmap.PixelFormat.GetBpp()
                 Me.Height = Bitmap.Height
                 Me.Version = 14000
@@ -853,7 +855,8 @@ Namespace DalnoZo.Radical
 
             Public Sub New(ByVal ParentChunk As Chunk, ByVal Bitmap As Bitmap)
                 MyBase.New(ParentChunk)
-                Me.Children.Add(New P3D.ImageChunk(Me, Bitmap, Me.Name))
+                ' Name is not set yet here, so the image is named "" to be writable.
+                Me.Children.Add(New P3D.ImageChunk(Me, Bitmap, ""))
                 Me.ImageHeight = Bitmap.Height
                 Me.ImageWidth = Bitmap.Width
                 Me.BlitBorder = 0

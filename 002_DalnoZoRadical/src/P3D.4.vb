@@ -343,7 +343,9 @@ Partial Public NotInheritable Class P3D
             ' throws OverflowException before anything is written.
             BWriter.Write(Me.NumLines)
             For i As Integer = 0 To Me.NumLines - 1
-                BWriter.Write(Me.History(i))
+                ' One length byte, then the ASCII text, as ReadHeader reads it.
+                BWriter.Write(CByte(Me.History(i).Length))
+                BWriter.Write(Encoding.ASCII.GetBytes(Me.History(i)))
             Next
         End Sub
         Public Overrides Sub ReadHeader(ByVal Stream As System.IO.Stream, ByVal Length As Long)

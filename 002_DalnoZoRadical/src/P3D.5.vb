@@ -552,9 +552,12 @@ Partial Public NotInheritable Class P3D
         Public Function LoadChunk(Path As String, Group As String) As Chunk
             Dim FileStream As New IO.FileStream(Path, IO.FileMode.Open, IO.FileAccess.Read)
             Dim Chunk As New Pure3DFileChunk(Nothing)
-            Chunk.Read(FileStream)
-            FileStream.Close()
-            FileStream.Dispose()
+            Try
+                Chunk.Read(FileStream)
+            Finally
+                FileStream.Close()
+                FileStream.Dispose()
+            End Try
             Return LoadChunk(Chunk, Group)
         End Function
         Public Function LoadChunk(Path As String) As Chunk

@@ -40,9 +40,11 @@ Partial Public Class Pure3DControl
     ' object subs
     Public Sub UnloadFile(ByVal LoadedFile As LoadedFile)
         ' Handlers see the file before it is disposed and removed.
-        RaiseEvent FileUnload(LoadedFile)
-        LoadedFile.Dispose()
-        LoadedFiles.Remove(LoadedFile)
+        SyncLock LoadedFiles
+            RaiseEvent FileUnload(LoadedFile)
+            LoadedFile.Dispose()
+            LoadedFiles.Remove(LoadedFile)
+        End SyncLock
     End Sub
 
     ''' <summary>
