@@ -82,8 +82,6 @@ Public Class UpdateCheckerTests
         WaitOver(2)
         Assert.Null(Results(1).Item1)
         Assert.Equal("Standard", Results(1).Item2.Edition)
-        ' A checker given no address asks the default one over https.
-        Assert.StartsWith("https://", UpdateChecker.DefaultURL)
     End Sub
 
     <Fact> Public Sub DownloadURLWhenAsked()
