@@ -182,7 +182,7 @@ Public Class SoundPreview
         End If
     End Sub
 
-    Private Sub Panel1_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Bar1.MouseDown, Bar1.MouseMove
+    Private Sub Bar1_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Bar1.MouseDown, Bar1.MouseMove
         If e.Button = Windows.Forms.MouseButtons.Left AndAlso Not _Sound Is Nothing Then
             ' While dragging, the tick leaves Bar1 alone.
             Seeking = True
@@ -192,7 +192,7 @@ Public Class SoundPreview
         End If
     End Sub
 
-    Private Sub Panel1_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Bar1.MouseUp
+    Private Sub Bar1_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Bar1.MouseUp
         ' Unchecking Loop below would otherwise run CheckBox2_CheckedChanged and pause at the old
         ' position before the seek is applied.
         Safe = True
