@@ -69,8 +69,8 @@ Public Class SoundPreview
             Bar3.Peak = Math.Max(Bar3.Peak, Value(1))
 
             ' The timer keeps running after playback stops until both meters reach zero.
-            If Not _Playing AndAlso CBool(Bar2.Peak = 0) AndAlso CBool(Bar3.Peak = 0) AndAlso _
-                CBool(Bar2.Value = 0) AndAlso CBool(Bar3.Value = 0) Then
+            If Not _Playing AndAlso Bar2.Peak = 0 AndAlso Bar3.Peak = 0 AndAlso _
+                Bar2.Value = 0 AndAlso Bar3.Value = 0 Then
                 Timer1.Enabled = False
             End If
         End If
