@@ -225,8 +225,7 @@ Public Class LegacyADPCMAudio : Inherits LegacyAudio
     Public Shared Function Load(ByVal Stream As IO.Stream, ByVal Length As Integer) As LegacyADPCMAudio
         If Stream.Length - Stream.Position < Length Then Return Nothing
         Dim B As New IO.BinaryReader(Stream)
-        Dim Temp() As Byte = B.ReadBytes(Length)
-        Return New LegacyADPCMAudio(Temp)
+        Return New LegacyADPCMAudio(B.ReadBytes(Length))
     End Function
 #End Region
 End Class
@@ -256,8 +255,7 @@ Public Class LegacyPCMAudio : Inherits LegacyAudio
     Public Shared Function Load(ByVal Stream As IO.Stream, ByVal Length As Integer) As LegacyPCMAudio
         If Stream.Length - Stream.Position < Length Then Return Nothing
         Dim B As New IO.BinaryReader(Stream)
-        Dim Temp() As Byte = B.ReadBytes(Length)
-        Return New LegacyPCMAudio(Temp)
+        Return New LegacyPCMAudio(B.ReadBytes(Length))
     End Function
 #End Region
 End Class
