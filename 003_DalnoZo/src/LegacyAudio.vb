@@ -102,7 +102,7 @@ Public Class LegacyPCMWAVAudio : Inherits LegacyAudio
         W.Write(System.Text.Encoding.ASCII.GetBytes("WAVE"))
         W.Write(System.Text.Encoding.ASCII.GetBytes("fmt "))
         ' The fmt body is always written as the 16-byte form, with no extension.
-        W.Write(CInt(16))
+        W.Write(16)
         W.Write(AudioFormat)
         W.Write(NumChannels)
         W.Write(SampleRate)
@@ -180,17 +180,17 @@ Public Class LegacyVAGAudio : Inherits LegacyAudio
         Dim W As New IO.BinaryWriter(Stream)
         W.Write(System.Text.Encoding.ASCII.GetBytes("VAGp"))
         W.Write(Version, True)
-        W.Write(CInt(0), True)
+        W.Write(0, True)
         W.Write(Data.Length, True)
         W.Write(SampleRate, True)
-        W.Write(CInt(0), True)
-        W.Write(CInt(0), True)
-        W.Write(CInt(0), True)
+        W.Write(0, True)
+        W.Write(0, True)
+        W.Write(0, True)
         W.Write(Name, 16, System.Text.Encoding.ASCII)
-        W.Write(CInt(0), True)
-        W.Write(CInt(0), True)
-        W.Write(CInt(0), True)
-        W.Write(CInt(0), True)
+        W.Write(0, True)
+        W.Write(0, True)
+        W.Write(0, True)
+        W.Write(0, True)
         W.Write(Data)
     End Sub
 
@@ -225,8 +225,7 @@ Public Class LegacyADPCMAudio : Inherits LegacyAudio
     Public Shared Function Load(ByVal Stream As IO.Stream, ByVal Length As Integer) As LegacyADPCMAudio
         If Stream.Length - Stream.Position < Length Then Return Nothing
         Dim B As New IO.BinaryReader(Stream)
-        Dim Temp() As Byte = B.ReadBytes(Length)
-        Return New LegacyADPCMAudio(Temp)
+        Return New LegacyADPCMAudio(B.ReadBytes(Length))
     End Function
 #End Region
 End Class
@@ -256,8 +255,7 @@ Public Class LegacyPCMAudio : Inherits LegacyAudio
     Public Shared Function Load(ByVal Stream As IO.Stream, ByVal Length As Integer) As LegacyPCMAudio
         If Stream.Length - Stream.Position < Length Then Return Nothing
         Dim B As New IO.BinaryReader(Stream)
-        Dim Temp() As Byte = B.ReadBytes(Length)
-        Return New LegacyPCMAudio(Temp)
+        Return New LegacyPCMAudio(B.ReadBytes(Length))
     End Function
 #End Region
 End Class

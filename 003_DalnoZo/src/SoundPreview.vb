@@ -69,8 +69,8 @@ Public Class SoundPreview
             Bar3.Peak = Math.Max(Bar3.Peak, Value(1))
 
             ' The timer keeps running after playback stops until both meters reach zero.
-            If Not _Playing AndAlso CBool(Bar2.Peak = 0) AndAlso CBool(Bar3.Peak = 0) AndAlso _
-                CBool(Bar2.Value = 0) AndAlso CBool(Bar3.Value = 0) Then
+            If Not _Playing AndAlso Bar2.Peak = 0 AndAlso Bar3.Peak = 0 AndAlso _
+                Bar2.Value = 0 AndAlso Bar3.Value = 0 Then
                 Timer1.Enabled = False
             End If
         End If
@@ -182,7 +182,7 @@ Public Class SoundPreview
         End If
     End Sub
 
-    Private Sub Panel1_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Bar1.MouseDown, Bar1.MouseMove
+    Private Sub Bar1_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Bar1.MouseDown, Bar1.MouseMove
         If e.Button = Windows.Forms.MouseButtons.Left AndAlso Not _Sound Is Nothing Then
             ' While dragging, the tick leaves Bar1 alone.
             Seeking = True
@@ -192,7 +192,7 @@ Public Class SoundPreview
         End If
     End Sub
 
-    Private Sub Panel1_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Bar1.MouseUp
+    Private Sub Bar1_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Bar1.MouseUp
         ' Unchecking Loop below would otherwise run CheckBox2_CheckedChanged and pause at the old
         ' position before the seek is applied.
         Safe = True
