@@ -38,12 +38,10 @@ Public Class CompressedStream
                 If HeaderByte = 0 Then
                     ' Read a string of uncompressed data.
                     If InBuffer(InBufferOffset) = 0 Then
-                        Dim b1 As Byte
                         Do
-                            b1 = InBuffer(InBufferOffset + 1)
                             HeaderByte += 255
                             InBufferOffset += 1
-                        Loop While b1 = 0
+                        Loop While InBuffer(InBufferOffset) = 0
                     End If
                     HeaderByte += InBuffer(InBufferOffset)
                     OutBuffer(OutBufferOffset) = InBuffer(InBufferOffset + 1)
@@ -65,34 +63,27 @@ Public Class CompressedStream
                     InBufferPos += 1
                     OutBuffer(OutBufferPos) = InBuffer(InBufferPos + 1)
                     InBufferPos += 1
-                    Dim b As Byte = InBuffer(InBufferPos + 1)
                     OutBufferPos += 1
                     InBufferPos += 1
-                    OutBuffer(OutBufferPos) = b
-                    Dim b2 As Byte = InBuffer(InBufferPos + 1)
+                    OutBuffer(OutBufferPos) = InBuffer(InBufferPos)
                     OutBufferPos += 1
                     InBufferPos += 1
-                    OutBuffer(OutBufferPos) = b2
-                    Dim b3 As Byte = InBuffer(InBufferPos + 1)
+                    OutBuffer(OutBufferPos) = InBuffer(InBufferPos)
                     OutBufferPos += 1
                     InBufferPos += 1
-                    OutBuffer(OutBufferPos) = b3
-                    Dim b4 As Byte = InBuffer(InBufferPos + 1)
+                    OutBuffer(OutBufferPos) = InBuffer(InBufferPos)
                     OutBufferPos += 1
                     InBufferPos += 1
-                    OutBuffer(OutBufferPos) = b4
-                    Dim b5 As Byte = InBuffer(InBufferPos + 1)
+                    OutBuffer(OutBufferPos) = InBuffer(InBufferPos)
                     OutBufferPos += 1
                     InBufferPos += 1
-                    OutBuffer(OutBufferPos) = b5
-                    Dim b6 As Byte = InBuffer(InBufferPos + 1)
+                    OutBuffer(OutBufferPos) = InBuffer(InBufferPos)
                     OutBufferPos += 1
                     InBufferPos += 1
-                    OutBuffer(OutBufferPos) = b6
-                    Dim b7 As Byte = InBuffer(InBufferPos + 1)
+                    OutBuffer(OutBufferPos) = InBuffer(InBufferPos)
                     OutBufferPos += 1
                     InBufferPos += 1
-                    OutBuffer(OutBufferPos) = b7
+                    OutBuffer(OutBufferPos) = InBuffer(InBufferPos)
                     OutBufferPos += 1
                     OutBuffer(OutBufferPos) = InBuffer(InBufferPos + 1)
                     OutBufferOffset = OutBufferPos + 1
@@ -109,44 +100,41 @@ Public Class CompressedStream
             Else
                 Dim NumBytes As UInt32 = HeaderByte Mod 16
                 If HeaderByte Mod 16 = 0 Then
-                    Dim b2 As UInt32 = &HF
+                    Dim ExtraBytes As UInt32 = &HF
                     If InBuffer(InBufferOffset) = 0 Then
-                        Dim b1 As Byte
                         Do
-                            b1 = InBuffer(InBufferOffset + 1)
-                            b2 += 255
+                            ExtraBytes += 255
                             InBufferOffset += 1
-                        Loop While b1 = 0
+                        Loop While InBuffer(InBufferOffset) = 0
                     End If
-                    NumBytes += InBuffer(InBufferOffset) + b2
+                    NumBytes += InBuffer(InBufferOffset) + ExtraBytes
                     InBufferOffset += 1
                 End If
-                Dim b As UInt32 = NumBytes \ 4
-                Dim c As Integer = OutBufferOffset - (((HeaderByte \ 16) Or (16 * InBuffer(InBufferOffset))))
+                Dim NumGroupsOfFour As UInt32 = NumBytes \ 4
+                Dim SourceOffset As Integer = OutBufferOffset - (((HeaderByte \ 16) Or (16 * InBuffer(InBufferOffset))))
                 InBufferOffset += 1
-                Dim d As UInt32 = NumBytes - (4 * (NumBytes \ 4))
+                Dim NumBytesLeft As UInt32 = NumBytes - (4 * (NumBytes \ 4))
                 Do
-                    OutBuffer(OutBufferOffset) = OutBuffer(c)
+                    OutBuffer(OutBufferOffset) = OutBuffer(SourceOffset)
                     Dim OutBufferPos As Integer = OutBufferOffset + 1
-                    Dim InBufferPos As Integer = c + 1
-                    OutBuffer(OutBufferPos) = OutBuffer(InBufferPos)
-                    Dim b3 As Byte = OutBuffer(InBufferPos + 1)
+                    Dim SourcePos As Integer = SourceOffset + 1
+                    OutBuffer(OutBufferPos) = OutBuffer(SourcePos)
                     OutBufferPos += 1
-                    InBufferPos += 1
-                    OutBuffer(OutBufferPos) = b3
+                    SourcePos += 1
+                    OutBuffer(OutBufferPos) = OutBuffer(SourcePos)
                     OutBufferPos += 1
-                    OutBuffer(OutBufferPos) = OutBuffer(InBufferPos + 1)
+                    OutBuffer(OutBufferPos) = OutBuffer(SourcePos + 1)
                     OutBufferOffset = OutBufferPos + 1
-                    c = InBufferPos + 2
+                    SourceOffset = SourcePos + 2
                     Pos += 4
-                    b -= 1
-                Loop While b <> 0
-                Pos += d
-                While d <> 0
-                    OutBuffer(OutBufferOffset) = OutBuffer(c)
+                    NumGroupsOfFour -= 1
+                Loop While NumGroupsOfFour <> 0
+                Pos += NumBytesLeft
+                While NumBytesLeft <> 0
+                    OutBuffer(OutBufferOffset) = OutBuffer(SourceOffset)
                     OutBufferOffset += 1
-                    c += 1
-                    d -= 1
+                    SourceOffset += 1
+                    NumBytesLeft -= 1
                 End While
             End If
         End While
