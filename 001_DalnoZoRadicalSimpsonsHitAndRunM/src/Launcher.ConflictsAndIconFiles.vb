@@ -76,8 +76,8 @@ Public Class LSPArchiveCopyable
     ''' </summary>
     ''' <param name="Stream">The stream to copy the archive to.</param>
     Public Overridable Sub CopyTo(ByVal Stream As IO.Stream) Implements ICopyable.CopyTo
-        Using stream2 = New SubStream(Stream)
-            Archive.Save(stream2)
+        Using ArchiveStream = New SubStream(Stream)
+            Archive.Save(ArchiveStream)
         End Using
     End Sub
     ''' <summary>

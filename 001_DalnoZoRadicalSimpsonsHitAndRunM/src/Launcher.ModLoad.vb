@@ -348,7 +348,7 @@ Partial Public Class Launcher
             Return Icons.Count > 0
         End Function
 
-        Private Function HasCustomFile2(ByVal RelativePath As String, ByRef Found As String) As Boolean
+        Private Function HasUnredirectedCustomFile(ByVal RelativePath As String, ByRef Found As String) As Boolean
             For Each CustomFile As String In CustomFiles
                 If CustomFile.ToLower(CultureInfo.InvariantCulture).Replace("/", "\") Like RelativePath.ToLower(CultureInfo.InvariantCulture).Replace("/", "\") OrElse RelativePath.ToLower(CultureInfo.InvariantCulture).Replace("/", "\") Like CustomFile.ToLower(CultureInfo.InvariantCulture).Replace("/", "\") Then
                     Found = CustomFile
@@ -364,25 +364,25 @@ Partial Public Class Launcher
         ''' True, Found holds the matched list entry.
         ''' </summary>
         Public Function HasCustomFile(ByVal RelativePath As String, ByRef Found As String) As Boolean
-            If HasCustomFile2(RelativePath, Found) Then
+            If HasUnredirectedCustomFile(RelativePath, Found) Then
                 Return True
             Else
                 Dim Extension As String = IO.Path.GetExtension(RelativePath)
                 Dim List As List(Of String) = Nothing
                 If Me.Launcher.RedirectedExtensionsBySource.TryGetValue(Extension, List) Then
                     For Each TargetExtension As String In List
-                        If HasCustomFile2(IO.Path.ChangeExtension(RelativePath, TargetExtension), Found) Then Return True
+                        If HasUnredirectedCustomFile(IO.Path.ChangeExtension(RelativePath, TargetExtension), Found) Then Return True
                     Next
                 End If
                 If Me.Launcher.RedirectedExtensionsByTarget.TryGetValue(Extension, List) Then
                     For Each SourceExtension As String In List
-                        If HasCustomFile2(IO.Path.ChangeExtension(RelativePath, SourceExtension), Found) Then Return True
-                        Dim Target2List As List(Of String) = Nothing
-                        If Me.Launcher.RedirectedExtensionsBySource.TryGetValue(SourceExtension, Target2List) Then
-                            For Each TargetExtension2 As String In Target2List
+                        If HasUnredirectedCustomFile(IO.Path.ChangeExtension(RelativePath, SourceExtension), Found) Then Return True
+                        Dim SourceTargetList As List(Of String) = Nothing
+                        If Me.Launcher.RedirectedExtensionsBySource.TryGetValue(SourceExtension, SourceTargetList) Then
+                            For Each SourceTargetExtension As String In SourceTargetList
                                 ' The extension already tried is skipped among a source's
                                 ' other targets.
-                                If Not String.Equals(TargetExtension2, Extension, StringComparison.OrdinalIgnoreCase) AndAlso HasCustomFile2(IO.Path.ChangeExtension(RelativePath, TargetExtension2), Found) Then Return True
+                                If Not String.Equals(SourceTargetExtension, Extension, StringComparison.OrdinalIgnoreCase) AndAlso HasUnredirectedCustomFile(IO.Path.ChangeExtension(RelativePath, SourceTargetExtension), Found) Then Return True
                             Next
                         End If
                     Next

@@ -274,11 +274,11 @@ Partial Public Class Launcher
                         Dim NameProperty As INIFile.Section.Property = SettingSection.GetProperty("Name", False, False)
                         If NameProperty Is Nothing Then Throw New Exception(ApplyFormat("'{0}' section with '{1}' property value '{2}' missing '{3}' property.", "Setting", "Type", "Number", "Name"))
                         Dim IntegerProperty As INIFile.Section.Property = SettingSection.GetProperty("Integer", False, False)
-                        Dim Integer2 As Boolean
-                        If IntegerProperty Is Nothing OrElse Not IntegerProperty.GetValue(Integer2) Then Integer2 = False
+                        Dim IsInteger As Boolean
+                        If IntegerProperty Is Nothing OrElse Not IntegerProperty.GetValue(IsInteger) Then IsInteger = False
                         ' A Number setting with Integer set to true becomes an IntegerSetting.
                         ' A missing or unreadable Integer value gives a NumberSetting.
-                        If Integer2 Then
+                        If IsInteger Then
                             Dim NewSetting As New IntegerSetting(Me, NameProperty.Value, SettingSection)
                             Me.Settings.Add(NewSetting.Name, NewSetting)
                             Me.GetSettingPage(PageName, True).GetGroup(GroupName, True, False).Settings.Add(NewSetting)

@@ -135,12 +135,12 @@ Partial Public Class Launcher
             End Sub
 
             Public Sub Load(ByVal Section As DalnoZo.INIFile.Section, ByVal RequiredLauncher As Version)
-                Dim Property1 As DalnoZo.INIFile.Section.Property = Section.GetProperty("OutputPath", False, False)
-                If Property1 IsNot Nothing Then
+                Dim OutputPathProperty As DalnoZo.INIFile.Section.Property = Section.GetProperty("OutputPath", False, False)
+                If OutputPathProperty IsNot Nothing Then
                     ' Environment variables are expanded before the suffix check, so
                     ' "%TEMP%\Out.lmlm" passes once expanded. The check is case-sensitive, so a
                     ' path ending in ".LMLM" is rejected.
-                    OutputPath = Environment.ExpandEnvironmentVariables(Property1.Value)
+                    OutputPath = Environment.ExpandEnvironmentVariables(OutputPathProperty.Value)
                     If Not OutputPath.EndsWith(".lmlm", StringComparison.InvariantCulture) Then
                         Throw New Exception(LanguageLocalisation.ApplyFormat("The value of the '{0}' property must end with '{1}'.", {"OutputPath", ".lmlm"}))
                     End If
@@ -148,75 +148,75 @@ Partial Public Class Launcher
                     OutputPath = Nothing
                 End If
 
-                Dim Property2 As DalnoZo.INIFile.Section.Property = Section.GetProperty("Decompilable", False, False)
-                If Property2 Is Nothing OrElse Not Property2.GetValue(Decompilable) Then
+                Dim DecompilableProperty As DalnoZo.INIFile.Section.Property = Section.GetProperty("Decompilable", False, False)
+                If DecompilableProperty Is Nothing OrElse Not DecompilableProperty.GetValue(Decompilable) Then
                     Decompilable = False
                 End If
 
                 ' Exclusion rules pass True and inclusion rules pass False. Within FileNameRules
                 ' all excluded names come before all included ones, whatever their order in the
                 ' file. The folder rules below follow the same pattern.
-                Dim Property3 As DalnoZo.INIFile.Section.Property = Section.GetProperty("ExcludedFileName", False, False)
-                Do Until Property3 Is Nothing
-                    FileNameRules.Add(New NameRule(True, Property3.Value))
-                    Property3 = Property3.GetNextDuplicateProperty(False)
+                Dim ExcludedFileNameProperty As DalnoZo.INIFile.Section.Property = Section.GetProperty("ExcludedFileName", False, False)
+                Do Until ExcludedFileNameProperty Is Nothing
+                    FileNameRules.Add(New NameRule(True, ExcludedFileNameProperty.Value))
+                    ExcludedFileNameProperty = ExcludedFileNameProperty.GetNextDuplicateProperty(False)
                 Loop
 
-                Dim Property4 As DalnoZo.INIFile.Section.Property = Section.GetProperty("IncludedFileName", False, False)
-                Do Until Property4 Is Nothing
-                    FileNameRules.Add(New NameRule(False, Property4.Value))
-                    Property4 = Property4.GetNextDuplicateProperty(False)
+                Dim IncludedFileNameProperty As DalnoZo.INIFile.Section.Property = Section.GetProperty("IncludedFileName", False, False)
+                Do Until IncludedFileNameProperty Is Nothing
+                    FileNameRules.Add(New NameRule(False, IncludedFileNameProperty.Value))
+                    IncludedFileNameProperty = IncludedFileNameProperty.GetNextDuplicateProperty(False)
                 Loop
 
-                Dim Property5 As DalnoZo.INIFile.Section.Property = Section.GetProperty("ExcludedFolderName", False, False)
-                Do Until Property5 Is Nothing
-                    FolderNameRules.Add(New NameRule(True, Property5.Value))
-                    Property5 = Property5.GetNextDuplicateProperty(False)
+                Dim ExcludedFolderNameProperty As DalnoZo.INIFile.Section.Property = Section.GetProperty("ExcludedFolderName", False, False)
+                Do Until ExcludedFolderNameProperty Is Nothing
+                    FolderNameRules.Add(New NameRule(True, ExcludedFolderNameProperty.Value))
+                    ExcludedFolderNameProperty = ExcludedFolderNameProperty.GetNextDuplicateProperty(False)
                 Loop
 
-                Dim Property6 As DalnoZo.INIFile.Section.Property = Section.GetProperty("IncludedFolderName", False, False)
-                Do Until Property6 Is Nothing
-                    FolderNameRules.Add(New NameRule(False, Property6.Value))
-                    Property6 = Property6.GetNextDuplicateProperty(False)
+                Dim IncludedFolderNameProperty As DalnoZo.INIFile.Section.Property = Section.GetProperty("IncludedFolderName", False, False)
+                Do Until IncludedFolderNameProperty Is Nothing
+                    FolderNameRules.Add(New NameRule(False, IncludedFolderNameProperty.Value))
+                    IncludedFolderNameProperty = IncludedFolderNameProperty.GetNextDuplicateProperty(False)
                 Loop
 
-                Dim Property7 As DalnoZo.INIFile.Section.Property = Section.GetProperty("MinifyArt", False, False)
-                If Property7 Is Nothing OrElse Not Property7.GetValue(MinifyArt) Then
+                Dim MinifyArtProperty As DalnoZo.INIFile.Section.Property = Section.GetProperty("MinifyArt", False, False)
+                If MinifyArtProperty Is Nothing OrElse Not MinifyArtProperty.GetValue(MinifyArt) Then
                     MinifyArt = Not Decompilable
                 End If
 
-                Dim Property8 As DalnoZo.INIFile.Section.Property = Section.GetProperty("MinifyPNGs", False, False)
-                If Property8 Is Nothing OrElse Not Property8.GetValue(MinifyPNGs) Then
+                Dim MinifyPNGsProperty As DalnoZo.INIFile.Section.Property = Section.GetProperty("MinifyPNGs", False, False)
+                If MinifyPNGsProperty Is Nothing OrElse Not MinifyPNGsProperty.GetValue(MinifyPNGs) Then
                     MinifyPNGs = Not Decompilable
                 End If
 
-                Dim Property9 As DalnoZo.INIFile.Section.Property = Section.GetProperty("MinifyXMLs", False, False)
-                If Property9 Is Nothing OrElse Not Property9.GetValue(MinifyXMLs) Then
+                Dim MinifyXMLsProperty As DalnoZo.INIFile.Section.Property = Section.GetProperty("MinifyXMLs", False, False)
+                If MinifyXMLsProperty Is Nothing OrElse Not MinifyXMLsProperty.GetValue(MinifyXMLs) Then
                     MinifyXMLs = Not Decompilable
                 End If
 
-                Dim Property10 As DalnoZo.INIFile.Section.Property = Section.GetProperty("IncludeHidden", False, False)
-                If Property10 Is Nothing OrElse Not Property10.GetValue(IncludeHidden) Then
+                Dim IncludeHiddenProperty As DalnoZo.INIFile.Section.Property = Section.GetProperty("IncludeHidden", False, False)
+                If IncludeHiddenProperty Is Nothing OrElse Not IncludeHiddenProperty.GetValue(IncludeHidden) Then
                     IncludeHidden = Decompilable
                 End If
 
-                Dim Property11 As DalnoZo.INIFile.Section.Property = Section.GetProperty("IncludeModifiedDates", False, False)
-                If Property11 Is Nothing OrElse Not Property11.GetValue(IncludeModifiedDates) Then
+                Dim IncludeModifiedDatesProperty As DalnoZo.INIFile.Section.Property = Section.GetProperty("IncludeModifiedDates", False, False)
+                If IncludeModifiedDatesProperty Is Nothing OrElse Not IncludeModifiedDatesProperty.GetValue(IncludeModifiedDates) Then
                     IncludeModifiedDates = Decompilable
                 End If
 
-                Dim Property12 As DalnoZo.INIFile.Section.Property = Section.GetProperty("IncludeEmptyFolders", False, False)
-                If Property12 Is Nothing OrElse Not Property12.GetValue(IncludeEmptyFolders) Then
+                Dim IncludeEmptyFoldersProperty As DalnoZo.INIFile.Section.Property = Section.GetProperty("IncludeEmptyFolders", False, False)
+                If IncludeEmptyFoldersProperty Is Nothing OrElse Not IncludeEmptyFoldersProperty.GetValue(IncludeEmptyFolders) Then
                     IncludeEmptyFolders = Decompilable
                 End If
 
-                Dim Property13 As DalnoZo.INIFile.Section.Property = Section.GetProperty("RewriteMetaINI", False, False)
-                If Property13 Is Nothing OrElse Not Property13.GetValue(RewriteMetaINI) Then
+                Dim RewriteMetaINIProperty As DalnoZo.INIFile.Section.Property = Section.GetProperty("RewriteMetaINI", False, False)
+                If RewriteMetaINIProperty Is Nothing OrElse Not RewriteMetaINIProperty.GetValue(RewriteMetaINI) Then
                     RewriteMetaINI = Not Decompilable
                 End If
 
-                Dim Property14 As DalnoZo.INIFile.Section.Property = Section.GetProperty("Encryption", False, False)
-                If Property14 Is Nothing OrElse Not Property14.GetValue(Me.Encryption) Then
+                Dim EncryptionProperty As DalnoZo.INIFile.Section.Property = Section.GetProperty("Encryption", False, False)
+                If EncryptionProperty Is Nothing OrElse Not EncryptionProperty.GetValue(Me.Encryption) Then
                     Me.Encryption = GetEncryptionDefault(RequiredLauncher)
                 End If
 
@@ -225,22 +225,22 @@ Partial Public Class Launcher
                 ' SetDefaults clears the list, so each call appends another set.
                 AddDefaultEncryptionNameRules()
 
-                Dim Property15 As DalnoZo.INIFile.Section.Property = Section.GetProperty("NonencryptedFileName", False, False)
-                Do Until Property15 Is Nothing
-                    EncryptionNameRules.Add(New NameRule(True, Property15.Value))
-                    Property15 = Property15.GetNextDuplicateProperty(False)
+                Dim NonencryptedFileNameProperty As DalnoZo.INIFile.Section.Property = Section.GetProperty("NonencryptedFileName", False, False)
+                Do Until NonencryptedFileNameProperty Is Nothing
+                    EncryptionNameRules.Add(New NameRule(True, NonencryptedFileNameProperty.Value))
+                    NonencryptedFileNameProperty = NonencryptedFileNameProperty.GetNextDuplicateProperty(False)
                 Loop
 
-                Dim Property16 As DalnoZo.INIFile.Section.Property = Section.GetProperty("EncryptedFileName", False, False)
-                Do Until Property16 Is Nothing
-                    EncryptionNameRules.Add(New NameRule(False, Property16.Value))
-                    Property16 = Property16.GetNextDuplicateProperty(False)
+                Dim EncryptedFileNameProperty As DalnoZo.INIFile.Section.Property = Section.GetProperty("EncryptedFileName", False, False)
+                Do Until EncryptedFileNameProperty Is Nothing
+                    EncryptionNameRules.Add(New NameRule(False, EncryptedFileNameProperty.Value))
+                    EncryptedFileNameProperty = EncryptedFileNameProperty.GetNextDuplicateProperty(False)
                 Loop
 
-                Dim Property17 As DalnoZo.INIFile.Section.Property = Section.GetProperty("EncryptionMaximumSize", False, False)
+                Dim EncryptionMaximumSizeProperty As DalnoZo.INIFile.Section.Property = Section.GetProperty("EncryptionMaximumSize", False, False)
                 Dim MaximumSize As Long
                 ' Without a parsable value, EncryptionMaximumSize stays Nothing rather than 0.
-                If Property17 IsNot Nothing AndAlso Property17.GetValue(MaximumSize) Then
+                If EncryptionMaximumSizeProperty IsNot Nothing AndAlso EncryptionMaximumSizeProperty.GetValue(MaximumSize) Then
                     EncryptionMaximumSize = MaximumSize
                 Else
                     EncryptionMaximumSize = Nothing
@@ -436,20 +436,20 @@ Partial Public Class Launcher
 #Region "Load"
         Public Shared Sub LoadRequiredLaunchers(ByVal MiscellaneousSection As DalnoZo.INIFile.Section, ByVal RequiredLaunchers As List(Of Version))
             Dim Version As Version
-            Dim Property1 As DalnoZo.INIFile.Section.Property
+            Dim RequiredLauncherProperty As DalnoZo.INIFile.Section.Property
 
-            Property1 = MiscellaneousSection.GetProperty("RequiredLauncher", False, False)
-            Do Until Property1 Is Nothing
+            RequiredLauncherProperty = MiscellaneousSection.GetProperty("RequiredLauncher", False, False)
+            Do Until RequiredLauncherProperty Is Nothing
                 ' A malformed version string makes the Version constructor throw, so one bad
                 ' RequiredLauncher entry fails the whole load.
-                Version = New Version(Property1.Value)
+                Version = New Version(RequiredLauncherProperty.Value)
                 ' A duplicate version only breaks into the debugger in testing builds; it is still
                 ' added.
                 If Launcher.Testing AndAlso RequiredLaunchers.Contains(Version) Then
                     System.Diagnostics.Debugger.Break()
                 End If
                 RequiredLaunchers.Add(Version)
-                Property1 = Property1.GetNextDuplicateProperty(False)
+                RequiredLauncherProperty = RequiredLauncherProperty.GetNextDuplicateProperty(False)
             Loop
         End Sub
         Private Sub LoadRequiredLaunchers(ByVal MiscellaneousSection As DalnoZo.INIFile.Section)
@@ -459,50 +459,50 @@ Partial Public Class Launcher
             If Me.RequiredLaunchers.Count < 1 Then Throw New Exception(LanguageLocalisation.ApplyFormat("'{0}' section missing '{1}' property.", {"Miscellaneous", "RequiredLauncher"}))
         End Sub
         Public Overrides Function LoadMeta(ByVal MetaFile As DalnoZo.INIFile, ByVal MiscellaneousSection As DalnoZo.INIFile.Section, ByVal IgnoreDisabled As Boolean, ByVal IgnoreRequiredHacks As Boolean) As Boolean
-            Dim Property1 As DalnoZo.INIFile.Section.Property
-            Dim Property2 As DalnoZo.INIFile.Section.Property
-            Dim Property3 As DalnoZo.INIFile.Section.Property
-            Dim Property4 As DalnoZo.INIFile.Section.Property
-            Dim Property5 As DalnoZo.INIFile.Section.Property
-            Dim Property6 As DalnoZo.INIFile.Section.Property
-            Dim Property7 As DalnoZo.INIFile.Section.Property
-            Dim Property8 As DalnoZo.INIFile.Section.Property
-            Dim Property9 As DalnoZo.INIFile.Section.Property
-            Dim Property10 As DalnoZo.INIFile.Section.Property
-            Dim Property11 As DalnoZo.INIFile.Section.Property
-            Dim Property12 As DalnoZo.INIFile.Section.Property
-            Dim Property13 As DalnoZo.INIFile.Section.Property
-            Dim Property14 As DalnoZo.INIFile.Section.Property
+            Dim VersionProperty As DalnoZo.INIFile.Section.Property
+            Dim SupportsEnglishProperty As DalnoZo.INIFile.Section.Property
+            Dim SupportsDemoProperty As DalnoZo.INIFile.Section.Property
+            Dim SupportsInternationalProperty As DalnoZo.INIFile.Section.Property
+            Dim SupportsBestSellerSeriesProperty As DalnoZo.INIFile.Section.Property
+            Dim ResourceRequireProperty As DalnoZo.INIFile.Section.Property
+            Dim LauncherRequireProperty As DalnoZo.INIFile.Section.Property
+            Dim HackRequireProperty As DalnoZo.INIFile.Section.Property
+            Dim IgnoreLegacyModRequireProperty As DalnoZo.INIFile.Section.Property
+            Dim CommandLineArgumentRequireProperty As DalnoZo.INIFile.Section.Property
+            Dim AdvancedProperty As DalnoZo.INIFile.Section.Property
+            Dim ModProperty As DalnoZo.INIFile.Section.Property
+            Dim RequiredLicenseProperty As DalnoZo.INIFile.Section.Property
+            Dim SupportingHackProperty As DalnoZo.INIFile.Section.Property
             Dim SupportedFileProperties As List(Of String)
             Dim SupportedFolderProperties As List(Of String)
             Dim RequiredFileProperties As List(Of String)
             Dim RequiredFolderProperties As List(Of String)
             Dim AllowedFileProperties As List(Of String)
             Dim AllowedFolderProperties As List(Of String)
-            Dim Property15 As DalnoZo.INIFile.Section.Property
-            Dim Property16 As DalnoZo.INIFile.Section.Property
-            Dim Property17 As DalnoZo.INIFile.Section.Property
-            Dim Property18 As DalnoZo.INIFile.Section.Property
-            Dim Property19 As DalnoZo.INIFile.Section.Property
-            Dim Property20 As DalnoZo.INIFile.Section.Property
+            Dim SupportedFileProperty As DalnoZo.INIFile.Section.Property
+            Dim SupportedFolderProperty As DalnoZo.INIFile.Section.Property
+            Dim RequiredFileProperty As DalnoZo.INIFile.Section.Property
+            Dim RequiredFolderProperty As DalnoZo.INIFile.Section.Property
+            Dim AllowedFileProperty As DalnoZo.INIFile.Section.Property
+            Dim AllowedFolderProperty As DalnoZo.INIFile.Section.Property
             Dim ModFileConditionSection As DalnoZo.INIFile.Section
             Dim ModFolderConditionSection As DalnoZo.INIFile.Section
-            Dim Property21 As DalnoZo.INIFile.Section.Property
-            Dim Property22 As DalnoZo.INIFile.Section.Property
-            Dim Property23 As DalnoZo.INIFile.Section.Property
+            Dim FileHackProperty As DalnoZo.INIFile.Section.Property
+            Dim FileNameProperty As DalnoZo.INIFile.Section.Property
+            Dim FileHackRequiredProperty As DalnoZo.INIFile.Section.Property
             Dim HackRequired As Boolean
             Dim FileRequired As Boolean
             Dim ModFileCondition As Launcher.ModFileCondition
-            Dim Property24 As DalnoZo.INIFile.Section.Property
-            Dim Property25 As DalnoZo.INIFile.Section.Property
-            Dim Property26 As DalnoZo.INIFile.Section.Property
-            Dim HackRequired2 As Boolean
-            Dim FileRequired2 As Boolean
+            Dim FolderHackProperty As DalnoZo.INIFile.Section.Property
+            Dim FolderNameProperty As DalnoZo.INIFile.Section.Property
+            Dim FolderHackRequiredProperty As DalnoZo.INIFile.Section.Property
+            Dim FolderHackRequired As Boolean
+            Dim FolderFileRequired As Boolean
             Dim ModFolderCondition As Launcher.ModFileCondition
             Dim RedirectedExtensionsSection As DalnoZo.INIFile.Section
-            Dim Property27 As DalnoZo.INIFile.Section.Property
-            Dim Property28 As DalnoZo.INIFile.Section.Property
-            Dim Property29 As DalnoZo.INIFile.Section.Property
+            Dim SupportedExtensionProperty As DalnoZo.INIFile.Section.Property
+            Dim RequiredSystemProperty As DalnoZo.INIFile.Section.Property
+            Dim RequiredDLLProperty As DalnoZo.INIFile.Section.Property
 
             ' If the base load returns False, none of the hack-specific fields are read.
             If Not MyBase.LoadMeta(MetaFile, MiscellaneousSection, IgnoreDisabled, IgnoreRequiredHacks) Then Return False
@@ -514,9 +514,9 @@ Partial Public Class Launcher
             ' This must run before the Version fallback below, which indexes the first required
             ' launcher.
             Me.LoadRequiredLaunchers(MiscellaneousSection)
-            Property1 = MiscellaneousSection.GetProperty("Version", False, False)
-            If Property1 IsNot Nothing Then
-                Me.Version = Property1.Value
+            VersionProperty = MiscellaneousSection.GetProperty("Version", False, False)
+            If VersionProperty IsNot Nothing Then
+                Me.Version = VersionProperty.Value
             Else
                 ' Without a Version key, the version is PublicTesting when that is not Nothing,
                 ' otherwise the first required launcher, formatted.
@@ -525,92 +525,92 @@ Partial Public Class Launcher
 
             ' The return value of GetValue is ignored in these blocks. A present but rejected
             ' value is therefore not replaced by the False used when the key is absent.
-            Property2 = MiscellaneousSection.GetProperty("SupportsEnglish", False, False)
-            If Property2 IsNot Nothing Then
-                Property2.GetValue(Me.SupportsEnglish)
+            SupportsEnglishProperty = MiscellaneousSection.GetProperty("SupportsEnglish", False, False)
+            If SupportsEnglishProperty IsNot Nothing Then
+                SupportsEnglishProperty.GetValue(Me.SupportsEnglish)
             Else
                 Me.SupportsEnglish = False
             End If
 
-            Property3 = MiscellaneousSection.GetProperty("SupportsDemo", False, False)
-            If Property3 IsNot Nothing Then
-                Property3.GetValue(Me.SupportsDemo)
+            SupportsDemoProperty = MiscellaneousSection.GetProperty("SupportsDemo", False, False)
+            If SupportsDemoProperty IsNot Nothing Then
+                SupportsDemoProperty.GetValue(Me.SupportsDemo)
             Else
                 Me.SupportsDemo = False
             End If
 
-            Property4 = MiscellaneousSection.GetProperty("SupportsInternational", False, False)
-            If Property4 IsNot Nothing Then
-                Property4.GetValue(Me.SupportsInternational)
+            SupportsInternationalProperty = MiscellaneousSection.GetProperty("SupportsInternational", False, False)
+            If SupportsInternationalProperty IsNot Nothing Then
+                SupportsInternationalProperty.GetValue(Me.SupportsInternational)
             Else
                 Me.SupportsInternational = False
             End If
 
-            Property5 = MiscellaneousSection.GetProperty("SupportsBestSellerSeries", False, False)
-            If Property5 IsNot Nothing Then
-                Property5.GetValue(Me.SupportsBestSellerSeries)
+            SupportsBestSellerSeriesProperty = MiscellaneousSection.GetProperty("SupportsBestSellerSeries", False, False)
+            If SupportsBestSellerSeriesProperty IsNot Nothing Then
+                SupportsBestSellerSeriesProperty.GetValue(Me.SupportsBestSellerSeries)
             Else
                 Me.SupportsBestSellerSeries = False
             End If
 
-            Property6 = MiscellaneousSection.GetProperty("ResourceRequire", False, False)
-            If Property6 IsNot Nothing Then
-                Property6.GetValue(Me.ResourceRequire)
+            ResourceRequireProperty = MiscellaneousSection.GetProperty("ResourceRequire", False, False)
+            If ResourceRequireProperty IsNot Nothing Then
+                ResourceRequireProperty.GetValue(Me.ResourceRequire)
             Else
                 Me.ResourceRequire = False
             End If
 
-            Property7 = MiscellaneousSection.GetProperty("LauncherRequire", False, False)
-            If Property7 IsNot Nothing Then
-                Property7.GetValue(Me.LauncherRequire)
+            LauncherRequireProperty = MiscellaneousSection.GetProperty("LauncherRequire", False, False)
+            If LauncherRequireProperty IsNot Nothing Then
+                LauncherRequireProperty.GetValue(Me.LauncherRequire)
             Else
                 Me.LauncherRequire = False
             End If
 
-            Property8 = MiscellaneousSection.GetProperty("HackRequire", False, False)
-            If Property8 IsNot Nothing Then
-                Property8.GetValue(Me.HackRequire)
+            HackRequireProperty = MiscellaneousSection.GetProperty("HackRequire", False, False)
+            If HackRequireProperty IsNot Nothing Then
+                HackRequireProperty.GetValue(Me.HackRequire)
             Else
                 Me.HackRequire = False
             End If
 
-            Property9 = MiscellaneousSection.GetProperty("IgnoreLegacyModRequire", False, False)
-            If Property9 IsNot Nothing Then
-                Property9.GetValue(Me.IgnoreLegacyModRequire)
+            IgnoreLegacyModRequireProperty = MiscellaneousSection.GetProperty("IgnoreLegacyModRequire", False, False)
+            If IgnoreLegacyModRequireProperty IsNot Nothing Then
+                IgnoreLegacyModRequireProperty.GetValue(Me.IgnoreLegacyModRequire)
             Else
                 Me.IgnoreLegacyModRequire = False
             End If
 
-            Property10 = MiscellaneousSection.GetProperty("CommandLineArgumentRequire", False, False)
-            Do Until Property10 Is Nothing
-                Me.CommandLineArgumentRequires.Add(Property10.Value)
-                Property10 = Property10.GetNextDuplicateProperty(False)
+            CommandLineArgumentRequireProperty = MiscellaneousSection.GetProperty("CommandLineArgumentRequire", False, False)
+            Do Until CommandLineArgumentRequireProperty Is Nothing
+                Me.CommandLineArgumentRequires.Add(CommandLineArgumentRequireProperty.Value)
+                CommandLineArgumentRequireProperty = CommandLineArgumentRequireProperty.GetNextDuplicateProperty(False)
             Loop
 
-            Property11 = MiscellaneousSection.GetProperty("Advanced", False, False)
-            If Property11 IsNot Nothing Then
-                Property11.GetValue(Me.Advanced)
+            AdvancedProperty = MiscellaneousSection.GetProperty("Advanced", False, False)
+            If AdvancedProperty IsNot Nothing Then
+                AdvancedProperty.GetValue(Me.Advanced)
             Else
                 Me.Advanced = False
             End If
 
-            Property12 = MiscellaneousSection.GetProperty("Mod", False, False)
-            If Property12 IsNot Nothing Then
-                Property12.GetValue(Me.IsMod)
+            ModProperty = MiscellaneousSection.GetProperty("Mod", False, False)
+            If ModProperty IsNot Nothing Then
+                ModProperty.GetValue(Me.IsMod)
             Else
                 Me.IsMod = False
             End If
 
-            Property13 = MiscellaneousSection.GetProperty("RequiredLicense", False, False)
-            Do Until Property13 Is Nothing
-                Me.RequiredLicenses.Add(Property13.Value)
-                Property13 = Property13.GetNextDuplicateProperty(False)
+            RequiredLicenseProperty = MiscellaneousSection.GetProperty("RequiredLicense", False, False)
+            Do Until RequiredLicenseProperty Is Nothing
+                Me.RequiredLicenses.Add(RequiredLicenseProperty.Value)
+                RequiredLicenseProperty = RequiredLicenseProperty.GetNextDuplicateProperty(False)
             Loop
 
-            Property14 = MiscellaneousSection.GetProperty("SupportingHack", False, False)
-            Do Until Property14 Is Nothing
-                Me.SupportingHacks.Add(Property14.Value)
-                Property14 = Property14.GetNextDuplicateProperty(False)
+            SupportingHackProperty = MiscellaneousSection.GetProperty("SupportingHack", False, False)
+            Do Until SupportingHackProperty Is Nothing
+                Me.SupportingHacks.Add(SupportingHackProperty.Value)
+                SupportingHackProperty = SupportingHackProperty.GetNextDuplicateProperty(False)
             Loop
 
             ' The hack whose internal name is HackSupport must also have that display name,
@@ -631,40 +631,40 @@ Partial Public Class Launcher
             AllowedFileProperties = New List(Of String)
             AllowedFolderProperties = New List(Of String)
 
-            Property15 = MiscellaneousSection.GetProperty("SupportedFile", False, False)
-            Do Until Property15 Is Nothing
-                SupportedFileProperties.Add(Property15.Value)
-                Property15 = Property15.GetNextDuplicateProperty(False)
+            SupportedFileProperty = MiscellaneousSection.GetProperty("SupportedFile", False, False)
+            Do Until SupportedFileProperty Is Nothing
+                SupportedFileProperties.Add(SupportedFileProperty.Value)
+                SupportedFileProperty = SupportedFileProperty.GetNextDuplicateProperty(False)
             Loop
 
-            Property16 = MiscellaneousSection.GetProperty("SupportedFolder", False, False)
-            Do Until Property16 Is Nothing
-                SupportedFolderProperties.Add(Property16.Value)
-                Property16 = Property16.GetNextDuplicateProperty(False)
+            SupportedFolderProperty = MiscellaneousSection.GetProperty("SupportedFolder", False, False)
+            Do Until SupportedFolderProperty Is Nothing
+                SupportedFolderProperties.Add(SupportedFolderProperty.Value)
+                SupportedFolderProperty = SupportedFolderProperty.GetNextDuplicateProperty(False)
             Loop
 
-            Property17 = MiscellaneousSection.GetProperty("RequiredFile", False, False)
-            Do Until Property17 Is Nothing
-                RequiredFileProperties.Add(Property17.Value)
-                Property17 = Property17.GetNextDuplicateProperty(False)
+            RequiredFileProperty = MiscellaneousSection.GetProperty("RequiredFile", False, False)
+            Do Until RequiredFileProperty Is Nothing
+                RequiredFileProperties.Add(RequiredFileProperty.Value)
+                RequiredFileProperty = RequiredFileProperty.GetNextDuplicateProperty(False)
             Loop
 
-            Property18 = MiscellaneousSection.GetProperty("RequiredFolder", False, False)
-            Do Until Property18 Is Nothing
-                RequiredFolderProperties.Add(Property18.Value)
-                Property18 = Property18.GetNextDuplicateProperty(False)
+            RequiredFolderProperty = MiscellaneousSection.GetProperty("RequiredFolder", False, False)
+            Do Until RequiredFolderProperty Is Nothing
+                RequiredFolderProperties.Add(RequiredFolderProperty.Value)
+                RequiredFolderProperty = RequiredFolderProperty.GetNextDuplicateProperty(False)
             Loop
 
-            Property19 = MiscellaneousSection.GetProperty("AllowedFile", False, False)
-            Do Until Property19 Is Nothing
-                AllowedFileProperties.Add(Property19.Value)
-                Property19 = Property19.GetNextDuplicateProperty(False)
+            AllowedFileProperty = MiscellaneousSection.GetProperty("AllowedFile", False, False)
+            Do Until AllowedFileProperty Is Nothing
+                AllowedFileProperties.Add(AllowedFileProperty.Value)
+                AllowedFileProperty = AllowedFileProperty.GetNextDuplicateProperty(False)
             Loop
 
-            Property20 = MiscellaneousSection.GetProperty("AllowedFolder", False, False)
-            Do Until Property20 Is Nothing
-                AllowedFolderProperties.Add(Property20.Value)
-                Property20 = Property20.GetNextDuplicateProperty(False)
+            AllowedFolderProperty = MiscellaneousSection.GetProperty("AllowedFolder", False, False)
+            Do Until AllowedFolderProperty Is Nothing
+                AllowedFolderProperties.Add(AllowedFolderProperty.Value)
+                AllowedFolderProperty = AllowedFolderProperty.GetNextDuplicateProperty(False)
             Loop
 
             ' The shorthand keys become conditions owned by this hack. The last two arguments are
@@ -695,14 +695,14 @@ Partial Public Class Launcher
             ' FileRequired. A missing key leaves a Nothing property, and reading it throws.
             ModFileConditionSection = MetaFile.GetSection("ModFileCondition", False, False)
             Do Until ModFileConditionSection Is Nothing
-                Property21 = ModFileConditionSection.GetProperty("Hack", False, False)
-                Property22 = ModFileConditionSection.GetProperty("Name", False, False)
-                Property23 = ModFileConditionSection.GetProperty("HackRequired", False, False)
+                FileHackProperty = ModFileConditionSection.GetProperty("Hack", False, False)
+                FileNameProperty = ModFileConditionSection.GetProperty("Name", False, False)
+                FileHackRequiredProperty = ModFileConditionSection.GetProperty("HackRequired", False, False)
                 With ModFileConditionSection.GetProperty("FileRequired", False, False)
-                    Property23.GetValue(HackRequired)
+                    FileHackRequiredProperty.GetValue(HackRequired)
                     .GetValue(FileRequired)
                 End With
-                ModFileCondition = New Launcher.ModFileCondition(Property21.Value, Property22.Value, HackRequired, FileRequired)
+                ModFileCondition = New Launcher.ModFileCondition(FileHackProperty.Value, FileNameProperty.Value, HackRequired, FileRequired)
                 Me.ModFileConditions.Add(ModFileCondition)
                 ModFileConditionSection = ModFileConditionSection.GetNextDuplicateSection(False)
             Loop
@@ -710,45 +710,45 @@ Partial Public Class Launcher
             ' The same layout and requirement apply as for ModFileCondition sections.
             ModFolderConditionSection = MetaFile.GetSection("ModFolderCondition", False, False)
             Do Until ModFolderConditionSection Is Nothing
-                Property24 = ModFolderConditionSection.GetProperty("Hack", False, False)
-                Property25 = ModFolderConditionSection.GetProperty("Name", False, False)
-                Property26 = ModFolderConditionSection.GetProperty("HackRequired", False, False)
+                FolderHackProperty = ModFolderConditionSection.GetProperty("Hack", False, False)
+                FolderNameProperty = ModFolderConditionSection.GetProperty("Name", False, False)
+                FolderHackRequiredProperty = ModFolderConditionSection.GetProperty("HackRequired", False, False)
                 With ModFolderConditionSection.GetProperty("FileRequired", False, False)
-                    Property26.GetValue(HackRequired2)
-                    .GetValue(FileRequired2)
+                    FolderHackRequiredProperty.GetValue(FolderHackRequired)
+                    .GetValue(FolderFileRequired)
                 End With
-                ModFolderCondition = New Launcher.ModFileCondition(Property24.Value, Property25.Value, HackRequired2, FileRequired2)
+                ModFolderCondition = New Launcher.ModFileCondition(FolderHackProperty.Value, FolderNameProperty.Value, FolderHackRequired, FolderFileRequired)
                 Me.ModFolderConditions.Add(ModFolderCondition)
                 ModFolderConditionSection = ModFolderConditionSection.GetNextDuplicateSection(False)
             Loop
 
-            Property27 = MiscellaneousSection.GetProperty("SupportedExtension", False, False)
-            Do Until Property27 Is Nothing
-                Me.SupportedExtensions.Add(Property27.Value)
-                Property27 = Property27.GetNextDuplicateProperty(False)
+            SupportedExtensionProperty = MiscellaneousSection.GetProperty("SupportedExtension", False, False)
+            Do Until SupportedExtensionProperty Is Nothing
+                Me.SupportedExtensions.Add(SupportedExtensionProperty.Value)
+                SupportedExtensionProperty = SupportedExtensionProperty.GetNextDuplicateProperty(False)
             Loop
             RedirectedExtensionsSection = MetaFile.GetSection("RedirectedExtensions", False, False)
             If RedirectedExtensionsSection IsNot Nothing Then
                 ' Every key in the section becomes a pair, in file order. Nothing is merged or
                 ' deduplicated.
-                For Each Property30 As DalnoZo.INIFile.Section.Property In RedirectedExtensionsSection.Properties
-                    Me.RedirectedExtensions.Add(New KeyValuePair(Of String, String)(Property30.Key, Property30.Value))
-                Next Property30
+                For Each RedirectedExtensionProperty As DalnoZo.INIFile.Section.Property In RedirectedExtensionsSection.Properties
+                    Me.RedirectedExtensions.Add(New KeyValuePair(Of String, String)(RedirectedExtensionProperty.Key, RedirectedExtensionProperty.Value))
+                Next RedirectedExtensionProperty
             End If
 
-            Property28 = MiscellaneousSection.GetProperty("RequiredSystem", False, False)
-            If Property28 IsNot Nothing Then
+            RequiredSystemProperty = MiscellaneousSection.GetProperty("RequiredSystem", False, False)
+            If RequiredSystemProperty IsNot Nothing Then
                 ' A malformed RequiredSystem value throws here. An absent one leaves
                 ' RequiredSystem as Nothing.
-                Me.RequiredSystem = New Version(Property28.Value)
+                Me.RequiredSystem = New Version(RequiredSystemProperty.Value)
             Else
                 Me.RequiredSystem = Nothing
             End If
 
-            Property29 = MiscellaneousSection.GetProperty("RequiredDLL", False, False)
-            Do Until Property29 Is Nothing
-                Me.RequiredDLLs.Add(Property29.Value)
-                Property29 = Property29.GetNextDuplicateProperty(False)
+            RequiredDLLProperty = MiscellaneousSection.GetProperty("RequiredDLL", False, False)
+            Do Until RequiredDLLProperty Is Nothing
+                Me.RequiredDLLs.Add(RequiredDLLProperty.Value)
+                RequiredDLLProperty = RequiredDLLProperty.GetNextDuplicateProperty(False)
             Loop
 
             Return True

@@ -732,10 +732,10 @@ Partial Public Class Launcher
                 End If
 
                 ' Option properties are collected in file order, and having none is allowed.
-                Dim Option1 As INIFile.Section.Property = Section.GetProperty("Option", False, False)
-                Do Until Option1 Is Nothing
-                    Options.Add(Option1.Value)
-                    Option1 = Option1.GetNextDuplicateProperty(False)
+                Dim OptionProperty As INIFile.Section.Property = Section.GetProperty("Option", False, False)
+                Do Until OptionProperty Is Nothing
+                    Options.Add(OptionProperty.Value)
+                    OptionProperty = OptionProperty.GetNextDuplicateProperty(False)
                 Loop
             End Sub
 
