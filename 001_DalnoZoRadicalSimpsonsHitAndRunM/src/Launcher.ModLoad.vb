@@ -228,8 +228,8 @@ Partial Public Class Launcher
                             Dim IndexProperty As INIFile.Section.Property = Section.GetProperty("Index", False, False)
                             Dim Value As Int32
                             ' An index counts as custom only if it parses, is not in
-                            ' Util.CarIndices and is not 96.
-                            If IndexProperty IsNot Nothing AndAlso IndexProperty.GetValue(Value) AndAlso Not DalnoZo.Radical.Simpsons.HitAndRun.Util.CarIndices.Contains(Value) AndAlso Value <> 96 Then CustomCarIndices.Add(Value)
+                            ' Util.CarIndices and is not Util.UnknownCarIndex.
+                            If IndexProperty IsNot Nothing AndAlso IndexProperty.GetValue(Value) AndAlso Not DalnoZo.Radical.Simpsons.HitAndRun.Util.CarIndices.Contains(Value) AndAlso Value <> DalnoZo.Radical.Simpsons.HitAndRun.Util.UnknownCarIndex Then CustomCarIndices.Add(Value)
                             Section = Section.GetNextDuplicateSection(False)
                         Next
                     End If

@@ -535,10 +535,10 @@ Partial Public Class Launcher
                 ' The mounts run in a fixed order: the empty root, then data 1, then data 2.
                 FileSystem.MountNull("", True, FileAttributes.Directory, False, False)
                 If Archive1 IsNot Nothing Then
-                    FileSystem.MountLSPArchive("", False, FileAttributes.Directory, False, DirectCast(Archive1.Root, LSPArchive.LSPEntry), True, True, False)
+                    FileSystem.MountLSPArchive("", False, FileAttributes.Directory, False, Archive1.Root, True, True, False)
                 End If
                 If Archive2 IsNot Nothing Then
-                    FileSystem.MountLSPArchive("", False, FileAttributes.Directory, False, DirectCast(Archive2.Root, LSPArchive.LSPEntry), True, True, False)
+                    FileSystem.MountLSPArchive("", False, FileAttributes.Directory, False, Archive2.Root, True, True, False)
                 End If
                 ' Each pass may mount data that holds another pair of data files, so this
                 ' repeats until the mounted root shows neither name. Every pass sets
@@ -565,7 +565,7 @@ Partial Public Class Launcher
                 ' The file system is disposed when the Using block ends, including on the
                 ' early Return False.
                 Using FileSystem As New FileSystem
-                    FileSystem.MountLSPArchive("", True, FileAttributes.Directory, False, DirectCast(Archive.Root, LSPArchive.LSPEntry), True, True, False)
+                    FileSystem.MountLSPArchive("", True, FileAttributes.Directory, False, Archive.Root, True, True, False)
                     ' Encrypted data is mounted before Meta.ini is read, so a Meta.ini inside
                     ' the encrypted data is the one that gets loaded.
                     Me.MountEncryptedData(FileSystem)

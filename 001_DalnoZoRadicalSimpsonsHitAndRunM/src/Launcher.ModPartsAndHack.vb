@@ -271,11 +271,9 @@ Partial Public Class Launcher
             Public [Type] As Types
 
             Public Overrides Function ToString() As String
-                Dim Result As String = ""
                 ' A "|" in the type name is escaped with a backslash, and the field ends with "|".
                 ' For example, EncryptedModData gives "EncryptedModData|".
-                Result = Result & DalnoZo.Util.EscapeCharacters(Me.Type.ToString(), {"|"c}, "\"c) & "|"
-                Return Result
+                Return DalnoZo.Util.EscapeCharacters(Me.Type.ToString(), {"|"c}, "\"c) & "|"
             End Function
 
             Public Sub New(ByVal [Type] As Types)

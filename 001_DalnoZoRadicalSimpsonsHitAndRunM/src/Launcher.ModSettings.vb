@@ -132,7 +132,7 @@ Partial Public Class Launcher
                     ' option's value before comparing, so the condition's Value is written in
                     ' option values. With values 10, 20, 30 and index 2, it compares 30. Without a
                     ' value list the index itself is compared.
-                    Return CompareValue(CInt(DirectCast(ConditionSetting, MultipleChoiceSetting).Options2.GetValue(CInt(Value))), Me.Value, [Operator])
+                    Return CompareValue(DirectCast(ConditionSetting, MultipleChoiceSetting).Options2.GetValue(CInt(Value)), Me.Value, [Operator])
                 End Function
                 Public Overloads Overrides Function IsMet(ByVal Control As Control) As Boolean
                     ' The control must be a ComboBox. Its SelectedIndex is passed on as the option
