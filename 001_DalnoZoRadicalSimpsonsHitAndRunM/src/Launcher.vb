@@ -47,23 +47,24 @@ Partial Public Class Launcher
         If Testing AndAlso New Version(e._Header._OptionalHeader.MajorSubsystemVersion, e._Header._OptionalHeader.MinorSubsystemVersion) < New Version(6, 0) AndAlso e._Header._OptionalHeader._DataDirectories(9).Size > 0 Then _
             Debugger.Break()
 
-        ' fs2 is built over fs with "DATA", so fs must stay mounted while fs2 is in use. The
-        ' nested Using blocks dispose fs2 first.
-        Using fs = New DalnoZo.FileSystem
+        ' DataFileSystem is built over LibraryFileSystem with "DATA", so LibraryFileSystem must
+        ' stay mounted while DataFileSystem is in use. The nested Using blocks dispose
+        ' DataFileSystem first.
+        Using LibraryFileSystem = New DalnoZo.FileSystem
             Try
-                fs.MountWindowsLibrary("", True, IO.FileAttributes.Directory, False, Path, False)
+                LibraryFileSystem.MountWindowsLibrary("", True, IO.FileAttributes.Directory, False, Path, False)
             Catch ex As Exception
                 Errors.Add(New ResourceLoadError(LanguageLocalisation.ApplyFormat("Could not load the hack '{0}'. {1}", Name, ex.Message), Path, False))
                 Return
             End Try
 
-            Using fs2 = New DalnoZo.FileSystem
-                fs2.MountVirtualDirectory("", True, IO.FileAttributes.Directory, False, fs, "DATA", False)
+            Using DataFileSystem = New DalnoZo.FileSystem
+                DataFileSystem.MountVirtualDirectory("", True, IO.FileAttributes.Directory, False, LibraryFileSystem, "DATA", False)
 
                 ' If the LoadHacks overload returns False, the hack is loaded from "Meta.ini"
                 ' instead.
-                If Not LoadHacks(Name, Path, Errors, BeforeLoadCallback, OldMode, fs2, e, DLLsPath) Then _
-                    LoadHack(Name, Path, Errors, OldMode, fs2, DLLsPath, "Meta.ini", False, Nothing)
+                If Not LoadHacks(Name, Path, Errors, BeforeLoadCallback, OldMode, DataFileSystem, e, DLLsPath) Then _
+                    LoadHack(Name, Path, Errors, OldMode, DataFileSystem, DLLsPath, "Meta.ini", False, Nothing)
             End Using
         End Using
     End Sub
