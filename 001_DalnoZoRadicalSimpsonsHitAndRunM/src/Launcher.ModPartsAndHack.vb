@@ -300,20 +300,20 @@ Partial Public Class Launcher
                     MyBase.CopyTo(Stream)
                     Return
                 End If
-                Using SubStream1 As New SubStream(Stream)
-                    Dim Position As Long = SubStream1.Position
+                Using ArchiveStream As New SubStream(Stream)
+                    Dim Position As Long = ArchiveStream.Position
                     Archive.SetDataPositions(Position)
                     ' Data positions are set from the start offset before anything is written,
                     ' because the directory goes out first and must already reflect them.
-                    ' SubStream1 is written to again after this encryption stream is disposed, so
+                    ' ArchiveStream is written to again after this encryption stream is disposed, so
                     ' the encryption stream must leave it open.
-                    Using EncryptionStream As New Encryption.Stream(SubStream1, CryptoStreamMode.Write, False)
+                    Using EncryptionStream As New Encryption.Stream(ArchiveStream, CryptoStreamMode.Write, False)
                         Archive.SaveDirectory(EncryptionStream)
                     End Using
                     ' Only the directory is encrypted; the file data follows it unencrypted. The
                     ' encryption stream is already disposed here, so its output is complete before
                     ' the data starts.
-                    Archive.SaveData(SubStream1)
+                    Archive.SaveData(ArchiveStream)
                 End Using
             End Sub
         End Class
@@ -330,8 +330,8 @@ Partial Public Class Launcher
                     MyBase.CopyTo(Stream)
                     Return
                 End If
-                Using SubStream1 As New SubStream(Stream)
-                    Using EncryptionStream As New Encryption.Stream(SubStream1, CryptoStreamMode.Write, False)
+                Using ArchiveStream As New SubStream(Stream)
+                    Using EncryptionStream As New Encryption.Stream(ArchiveStream, CryptoStreamMode.Write, False)
                         ' Unlike Data1Copyable, the whole archive goes through the encryption
                         ' stream, directory and data alike.
                         Archive.Save(EncryptionStream)
